@@ -200,7 +200,7 @@ Public Class TerminalHelper
 
 	Public Async Function ConfirmTransaction(TransactionId As String, IsOK As Boolean) As Task
 		If IsNullString(TransactionId) Then Throw New ArgumentNullException(NameOf(TransactionId))
-		Dim c = New Confirm With {.SecureString = SecureString, .TransactionId = TransactionId, .OK = IsOK}
+		Dim c = New Confirm With {.SecureString = SecureString, .TransactionId = TransactionId, .ct = IsOK}
 		Dim r = Await Data.PostDataAsyncExe(Of ComGateLib.ConfirmResponse)(c, Nothing)
 		If r.IsConfirmed Then
 			Return

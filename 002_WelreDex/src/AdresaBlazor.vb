@@ -109,7 +109,7 @@ Public Class AdresaBlazor
         End Set
     End Property
 
-    Public Overrides Property RowVersion As String Implements ILogItem.RowVersion
+    Public Overrides Property RowVersion As String
 
     Public Property EntityId As String Implements ILogItem.EntityId
         Get

@@ -52,7 +52,7 @@ Public Class AdresaProduktuBlazor
         End Set
     End Property
 
-    Public Overrides Property RowVersion As String Implements PridaTra.ILogItem.RowVersion
+    Public Overrides Property RowVersion As String
 
     Public Property EntityId As String Implements PridaTra.ILogItem.EntityId
         Get

@@ -30,7 +30,7 @@ Public Class AtributBlazor
         End Set
     End Property
 
-    Public Overrides Property RowVersion As String Implements ILogItem.RowVersion
+    Public Overrides Property RowVersion As String
 
     Public Property EntityId As String Implements ILogItem.EntityId
         Get

@@ -31,7 +31,7 @@ Public Class AtributHodnotaBlazor
         End Set
     End Property
 
-    Public Overrides Property RowVersion As String Implements ILogItem.RowVersion
+    Public Overrides Property RowVersion As String
 
     Public Property EntityId As String Implements ILogItem.EntityId
         Get

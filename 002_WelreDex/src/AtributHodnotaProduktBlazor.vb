@@ -38,7 +38,7 @@ Public Class AtributHodnotaProduktBlazor
     ''' ProduktKod "P1", AtributNazev "Barva" and AtributHodnotaNazev "Modrá" give "P1 - Barva
     ''' (Modrá)".
     ''' </summary>
-    Public Overrides Property Summary As String Implements ILogItem.Summary
+    Public Overrides Property Summary As String
         Get
             Return ProduktKod + " - " + AtributNazev + " (" + AtributHodnotaNazev + ")"
         End Get

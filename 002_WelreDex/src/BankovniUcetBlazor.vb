@@ -53,7 +53,7 @@ Public Class BankovniUcetBlazor
     ''' <summary>
     ''' Summary, ILogItem.Summary and LogMessage all return Oznaceni.
     ''' </summary>
-    Public Overrides Property Summary As String Implements ILogItem.Summary
+    Public Overrides Property Summary As String
         Get
             Return Oznaceni
         End Get

@@ -143,7 +143,7 @@ Public Class CenaProduktuBlazor
     ''' The log summary is only ProduktKod. The public Summary also appends CenikNazev. Because this
     ''' member is private, it is reached only through ILogItem.
     ''' </summary>
-    Private Property Summary1 As String Implements ILogItem.Summary
+    Private Property Summary1 As String
         Get
             Return ProduktKod
         End Get

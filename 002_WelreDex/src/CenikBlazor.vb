@@ -80,7 +80,7 @@ Public Class CenikBlazor
     ''' <summary>
     ''' Same text as the public Summary. Keep both in step if one changes.
     ''' </summary>
-    Private Property Summary1 As String Implements ILogItem.Summary
+    Private Property Summary1 As String
         Get
             Return Nazev
         End Get

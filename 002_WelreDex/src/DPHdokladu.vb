@@ -90,7 +90,7 @@ Public Class DPHdokladuBlazor
             _Id = value
         End Set
     End Property
-    <ToExport(attribute:=False)>
+    <ToExport(Hide:=True)>
     Public Overrides Property Summary As String
         Get
             Return Me.VyseSazbyDPHoznaceni
@@ -119,7 +119,7 @@ Public Class DPHdokladuBlazor
     ''' Entries are logged under the Doklad value with entity name DokladES, not under this row's
     ''' Id.
     ''' </summary>
-    <ToExport(attribute:=False)>
+    <ToExport(Hide:=True)>
     Public Property EntityId As String Implements ILogItem.EntityId
         Get
             Return Me.Doklad
@@ -127,7 +127,7 @@ Public Class DPHdokladuBlazor
         Set(value As String)
         End Set
     End Property
-    <ToExport(attribute:=False)>
+    <ToExport(Hide:=True)>
     Public Property EntityName As String Implements ILogItem.EntityName
         Get
             Return "DokladES"
@@ -135,7 +135,7 @@ Public Class DPHdokladuBlazor
         Set(value As String)
         End Set
     End Property
-    <ToExport(attribute:=False)>
+    <ToExport(Hide:=True)>
     Public Property LogMessage As String Implements ILogItem.LogMessage
         Get
             Return "rate: " & Me.VyseSazbyDPHoznaceni
@@ -143,7 +143,7 @@ Public Class DPHdokladuBlazor
         Set(value As String)
         End Set
     End Property
-    <ToExport(attribute:=False)>
+    <ToExport(Hide:=True)>
     Public Property IsDependent As Boolean Implements ILogItem.IsDependent
         Get
             Return True

@@ -172,7 +172,7 @@ Public Class PolozkaDokladuODBlazor
         End Set
     End Property
 
-    Public Overrides Property RowVersion As String Implements ILogItem.RowVersion
+    Public Overrides Property RowVersion As String
 
     ''' <summary>
     ''' Returns the parent document key, not Id, so log entries for this line are recorded under its

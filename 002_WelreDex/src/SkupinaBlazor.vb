@@ -74,7 +74,7 @@ Public Class SkupinaBlazor
     ''' The same member serves as the override and ILogItem.Summary, so the audit log shows Nazev.
     ''' Assigned values are discarded.
     ''' </summary>
-    Public Overrides Property Summary As String Implements ILogItem.Summary
+    Public Overrides Property Summary As String
         Get
             Return Nazev
         End Get

@@ -132,7 +132,7 @@ Public Class Slozka2Blazor
     ''' <summary>
     ''' Mirrors Id; assigning EntityId has no effect, so change Id instead.
     ''' </summary>
-    Public Property EntityId As String Implements IEntity.EntityId
+    Public Property EntityId As String Implements ILogItem.EntityId
         Get
             Return Id
         End Get
@@ -144,7 +144,7 @@ Public Class Slozka2Blazor
     ''' Constant "Slozka" regardless of assignment, unlike BlazorEntityName which follows the
     ''' runtime type.
     ''' </summary>
-    Public Property EntityName As String Implements IEntity.EntityName
+    Public Property EntityName As String Implements ILogItem.EntityName
         Get
             Return "Slozka"
         End Get

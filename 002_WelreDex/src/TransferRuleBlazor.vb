@@ -90,7 +90,7 @@ Public Class TransferRuleBlazor
     End Property
 #End Region
 
-    Public Overrides Property Summary As String Implements ILogItem.Summary
+    Public Overrides Property Summary As String
         Get
             ' A header "Main" with RuleNr 3 gives "Main - 3".
             Return TransferRuleHeaderNazev & " - " & RuleNr

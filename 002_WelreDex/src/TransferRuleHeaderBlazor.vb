@@ -10,7 +10,7 @@ Public Class TransferRuleHeaderBlazor
     Public Overrides Property Id As String
     Public Property HeaderName As String
 
-    Public Overrides Property Summary As String Implements ILogItem.Summary
+    Public Overrides Property Summary As String
         Get
             Return HeaderName
         End Get

@@ -29,7 +29,7 @@ Public Class UmisteniBlazor
     ''' example, "A1  " in "Main" gives "A1 (Main)". This one member serves as both the override and
     ''' ILogItem.Summary.
     ''' </summary>
-    Public Overrides Property Summary As String Implements ILogItem.Summary
+    Public Overrides Property Summary As String
         Get
             Return Oznaceni?.TrimEnd() + " (" + SkladNazev + ")"
         End Get

@@ -59,7 +59,7 @@ Public Class UzaverkaBlazor
     ''' <summary>
     ''' The audit log gets Id here, not the date shown by the public Summary.
     ''' </summary>
-    Private Property ILogItem_Summary As String Implements ILogItem.Summary
+    Private Property ILogItem_Summary As String
         Get
             Return Id
         End Get

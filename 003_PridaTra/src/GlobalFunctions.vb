@@ -327,8 +327,9 @@ Public Class GlobalFunctions
         Dim dec_1 As List(Of String) = dec.Split(".").ToList
         If dec_1.Count > 2 Then
             Dim s As String = ""
-            For Each val In dec_1
-                If dec_1.IndexOf(val) = dec_1.Count - 1 Then
+            For i = 0 To dec_1.Count - 1
+                Dim val As String = dec_1(i)
+                If i = dec_1.Count - 1 Then
                     s = s & "." & val
                 Else
                     s = s & val
@@ -423,7 +424,7 @@ Public Class GlobalFunctions
         End If
 
         Dim arr As New StringBuilder
-        For Each Val In lst
+        For Each Val As T In lst
             Dim ValOut As String
             If IsNothing(Val) Then
                 ValOut = String.Empty
@@ -452,7 +453,7 @@ Public Class GlobalFunctions
         'res = [P0]|[P1]|[P2]
         Dim lst1 = lst.Split(New Char() {"|"}).ToList
         Dim lst2 As New List(Of String)
-        For Each str In lst1
+        For Each str As String In lst1
             If IsNullString(str) Then
                 lst2.Add(Nothing)
             Else
