@@ -123,7 +123,7 @@ Public Class CenaProduktuBlazor
             Else
                 retval += " - ?"
             End If
-            Return retval
+            Return retval + ")"
         End Get
         Set(value As String)
 
