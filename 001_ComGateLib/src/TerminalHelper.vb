@@ -170,6 +170,7 @@ Public Class TerminalHelper
 			If reversePayment.IsReversed Then Return originalStatus
 			If iteration > 5 Then Throw New Exception("Transakci se nepodařilo zrušit")
 			iteration += 1
+			Await Task.Delay(3000)
 		End While
 	End Function
 
@@ -190,10 +191,8 @@ Public Class TerminalHelper
 				Await CancelTrasaction(response.TransactionId)
 				cancelToken.ThrowIfCancellationRequested()
 			End If
-			cts.Dispose()
 			Return statusResponse
 		Catch ex As Exception
-			cts.Dispose()
 			Throw ex
 		End Try
 	End Function
