@@ -34,8 +34,7 @@ Public Class AtributHodnotaProduktBlazor
 
 
     ''' <summary>
-    ''' One property serves as both the overridden Summary and ILogItem.Summary. For example,
-    ''' ProduktKod "P1", AtributNazev "Barva" and AtributHodnotaNazev "Modrá" give "P1 - Barva
+    ''' For example, ProduktKod "P1", AtributNazev "Barva" and AtributHodnotaNazev "Modrá" give "P1 - Barva
     ''' (Modrá)".
     ''' </summary>
     Public Overrides Property Summary As String

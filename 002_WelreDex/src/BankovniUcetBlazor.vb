@@ -51,7 +51,7 @@ Public Class BankovniUcetBlazor
     Public Property Check As Boolean
 
     ''' <summary>
-    ''' Summary, ILogItem.Summary and LogMessage all return Oznaceni.
+    ''' Summary and LogMessage both return Oznaceni.
     ''' </summary>
     Public Overrides Property Summary As String
         Get

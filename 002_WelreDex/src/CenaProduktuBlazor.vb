@@ -140,8 +140,7 @@ Public Class CenaProduktuBlazor
     End Property
 
     ''' <summary>
-    ''' The log summary is only ProduktKod. The public Summary also appends CenikNazev. Because this
-    ''' member is private, it is reached only through ILogItem.
+    ''' Only ProduktKod; the public Summary also appends CenikNazev. Nothing reads this private member.
     ''' </summary>
     Private Property Summary1 As String
         Get

@@ -71,8 +71,7 @@ Public Class SkupinaBlazor
 
 
     ''' <summary>
-    ''' The same member serves as the override and ILogItem.Summary, so the audit log shows Nazev.
-    ''' Assigned values are discarded.
+    ''' Shows Nazev. Assigned values are discarded.
     ''' </summary>
     Public Overrides Property Summary As String
         Get

@@ -26,8 +26,7 @@ Public Class UmisteniBlazor
 
     ''' <summary>
     ''' Trailing spaces are trimmed from Oznaceni and SkladNazev is appended in parentheses. For
-    ''' example, "A1  " in "Main" gives "A1 (Main)". This one member serves as both the override and
-    ''' ILogItem.Summary.
+    ''' example, "A1  " in "Main" gives "A1 (Main)".
     ''' </summary>
     Public Overrides Property Summary As String
         Get

@@ -57,7 +57,7 @@ Public Class UzaverkaBlazor
     Public Overrides Property RowVersion As String
 
     ''' <summary>
-    ''' The audit log gets Id here, not the date shown by the public Summary.
+    ''' Id, not the date shown by the public Summary. Nothing reads this private member.
     ''' </summary>
     Private Property ILogItem_Summary As String
         Get
