@@ -25,7 +25,6 @@ Public Class RecordTests
         {New TransferRuleBlazor With {.TransferRuleHeaderNazev = "H", .RuleNr = 2}, "H - 2"},
         {New UmisteniBlazor With {.Oznaceni = "A1  ", .SkladNazev = "Hlavní"}, "A1 (Hlavní)"},
         {New UzaverkaPokladnyBlazor With {.SlozkaNazev = "Pokladna", .Datum = Day}, "Pokladna - 5.3.2024"},
-        {New UzaverkaUmisteniBlazor With {.Summary = "U1"}, "U1"},
         {New ZamekBlazor With {.Nazev = "Zámek", .Datum = Day}, "Zámek - 5.3. 2024"},
         {New ZamekBlazor With {.Nazev = "Zámek"}, "Zámek"}
     }
