@@ -14,7 +14,7 @@ public class CertificateSettingsList : ComponentBase {
     /// <summary>
     /// Query parameters for the grid; CertificateType is added in OnShown before the data loads.
     /// </summary>
-    ParamsHelper Param = ParamsHelper.CreateQueryParams(null);
+    ParamsHelper Param = ParamsHelper.CreateQueryParams();
     [CascadingParameter(Name = "Screen")]
     public MyScreenData Screen { get; set; }
     BlobFile cert;

@@ -1,6 +1,4 @@
 using PridaTra;
-using PridaTra.ComboQuery;
-using BraviVan.Components.ModalDialogs;
 using BraviVan.Models;
 using Microsoft.AspNetCore.Components;
 using System.ComponentModel.DataAnnotations;
@@ -9,7 +7,6 @@ using off = PridaTra.GlobalFunctions.BlazorEnum;
 using static PridaTra.GlobalFunctions;
 using print = Append.Blazor.Printing.IPrintingService;
 using Newtonsoft.Json;
-using static PridaTra.PodaniQuery.OdberDalsiZp;
 
 namespace BraviVan.Components
 {

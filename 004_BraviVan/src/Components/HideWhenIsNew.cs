@@ -1,6 +1,5 @@
 using PridaTra;
 using BraviVan.Models;
-using BraviVan.Utils;
 using Microsoft.AspNetCore.Components;
 using Microsoft.AspNetCore.Components.Rendering;
 

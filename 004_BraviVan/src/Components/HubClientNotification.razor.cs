@@ -1,9 +1,6 @@
 using BraviVan.API;
 using 
     BraviVan.Models;
-using BraviVan.Pages;
-using BraviVan.ViewModels;
-using BraviVan.Window;
 using Microsoft.AspNetCore.Components;
 using Microsoft.AspNetCore.Components.Authorization;
 using Microsoft.AspNetCore.Components.Forms;
@@ -15,7 +12,6 @@ using System;
 using System.Net.Http.Json;
 using System.Security.Claims;
 using System.Threading.Tasks;
-using static PridaTra.JSHandle;
 
 namespace BraviVan.Components
 {

@@ -9,7 +9,7 @@ namespace BraviVan.Components
         /// One parameter set is passed to both the filter and the grid, so the text typed under
         /// "ComboSummary" becomes part of the query the grid runs in LoadData.
         /// </summary>
-        ParamsHelper Params= ParamsHelper.CreateQueryParams(null);
+        ParamsHelper Params= ParamsHelper.CreateQueryParams();
 
         /// <summary>
         /// Set only by SelectedChanged. It stays null until the user picks a row and drives both

@@ -8,7 +8,7 @@ namespace BraviVan.Components
     using Microsoft.AspNetCore.Components.Rendering;
     using Microsoft.AspNetCore.Components.Web;
     using Microsoft.JSInterop;
-    using MyMessagebox;
+    using static BraviVan.Components.MyMessagebox;
     using System;
     using System.Collections.Generic;
     using System.Linq;

@@ -15,7 +15,7 @@ public class MyColumn: ComponentBase
 {
     [CascadingParameter] private List<MyColumn> ColumnsDefinition { get; set; }
     [Parameter] public string PropertyName { get; set; }
-    [Parameter] public MyGrid.TextAlignType TextAlign { get; set; } = MyGrid.TextAlignType.left;
+    [Parameter] public MyGrid.TextAlignType TextAlign { get; set; } = MyGrid.TextAlignType.none;
     public string TextAlignString
     {
         get
@@ -65,9 +65,9 @@ public class MyColumn: ComponentBase
     }
     [Parameter] public string? Background { get; set; }
     [Parameter] public string ButtonImage { get; set; }
-    [Parameter] public MyDataFormating.DateTimeForm DateFormat { get; set; } = MyDataFormating.DateTimeForm.NaturalDate;
-    [Parameter] public MyGrid.Control ControlType { get; set; } = MyGrid.Control.datalabel;
-    public MyGrid.OrderType Order { get; set; } = MyGrid.OrderType.No;
+    [Parameter] public MyDataFormating.DateTimeForm DateFormat { get; set; } = MyDataFormating.DateTimeForm.minutes;
+    [Parameter] public MyGrid.Control ControlType { get; set; } = MyGrid.Control.bytype;
+    public MyGrid.OrderType Order { get; set; } = MyGrid.OrderType.none;
     [Parameter] public EventCallback<object> OnClick { get; set; }
     [Parameter] public bool ColumnIsVisible { get; set; } = true;
     [Parameter] public RenderFragment<object> Content { get; set; }

@@ -228,7 +228,7 @@ namespace BraviVan.Components
       }
       else if (args.Key == "ArrowDown" || args.Key == "ArrowUp")
       {
-        if (!await this.Screen.CheckGridKeyDown(Dialog?.MyDialogId))
+        if (!await this.Screen.CheckGridKeyDown(Dialog?.MyDialogId, null))
         {
           if (!IsNew && HasGrid && !HideNextEntry) 
           {

@@ -16,8 +16,8 @@ namespace BraviVan.Components
         [CascadingParameter(Name = "Screen")] public MyScreenData Screen { get; set; }
 
         private MyExportDialogOptions Options { get; set; }
-        public ParamsHelper FileTypeCombo = ParamsHelper.CreateComboEnumParams(GlobalFunctions.BlazorEnum.ExportFileType);
-        public ParamsHelper LanguageCombo = ParamsHelper.CreateComboEnumParams(GlobalFunctions.BlazorEnum.ExportLanguage);
+        public ParamsHelper FileTypeCombo = ParamsHelper.CreateComboEnumParams(GlobalFunctions.BlazorEnum.FileType);
+        public ParamsHelper LanguageCombo = ParamsHelper.CreateComboEnumParams(GlobalFunctions.BlazorEnum.Language);
         /// <summary>
         /// True only when file type value "1" is chosen and the options do not ask for a PDF
         /// download; a non-numeric FileType value makes Convert.ToInt32 throw.
@@ -77,7 +77,7 @@ namespace BraviVan.Components
 
                 // Params is rebuilt on every show, so choices from an earlier opening are not
                 // carried over.
-                Params = ParamsHelper.CreateQueryParams(null);
+                Params = ParamsHelper.CreateQueryParams();
                 Params.AddValue("Language", Options.Language);
                 // With no allowed file types, FileType stays unset and the combo keeps its full
                 // list; Disabled then blocks confirm if the combo is shown.

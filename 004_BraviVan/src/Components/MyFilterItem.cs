@@ -64,7 +64,7 @@ public class MyFilterItem : ComponentBase
         if (Width == null)
         {
             if (ControlType == MyFilter.Control.combobox) Width = "180px";
-            if (ControlType == MyFilter.Control.text) Width = "100px";
+            if (ControlType == MyFilter.Control.textbox) Width = "100px";
             if (ControlType == MyFilter.Control.decimalvalue) Width = "100px";
             if (ControlType == MyFilter.Control.date) Width = "10rem";
             if (ControlType == MyFilter.Control.datetime) Width = "15rem";

@@ -45,7 +45,7 @@ namespace BraviVan.Components
             {
                 Value = (BlobFile)args.ItemToEdit;
                 // The attachment type picker appears only when the incoming file has no type yet.
-                if (Value.TypeOfBlob == BlobFile.BlobType.Unknown)
+                if (Value.TypeOfBlob == BlobFile.BlobType.none)
                 {
                     ShowBlobTypeCombo = true;
                 }
@@ -114,11 +114,11 @@ namespace BraviVan.Components
 
                 if (IsDataImport)
                 {
-                    // Both combos list UpdateAction values: insert handling allows only "1" and
+                    // Both combos list ImportAction values: insert handling allows only "1" and
                     // "2", error handling only "3" and "4".
-                    InsertCombo = ParamsHelper.CreateComboEnumParams(GlobalFunctions.BlazorEnum.UpdateAction);
+                    InsertCombo = ParamsHelper.CreateComboEnumParams(GlobalFunctions.BlazorEnum.ImportAction);
                     InsertCombo.SetAllowed(new List<string>() { "1", "2" });
-                    ErrorCombo = ParamsHelper.CreateComboEnumParams(GlobalFunctions.BlazorEnum.UpdateAction);
+                    ErrorCombo = ParamsHelper.CreateComboEnumParams(GlobalFunctions.BlazorEnum.ImportAction);
                     ErrorCombo.SetAllowed(new List<string>() { "3", "4" });
                     ((ParamsHelper)Params).AddValue("Summary", Title);
                 }
@@ -158,7 +158,7 @@ namespace BraviVan.Components
 
             // An unknown attachment type stops the save with a message on TypeOfBlobId; the dialog
             // stays open.
-            if (Value.TypeOfBlob == BlobFile.BlobType.Unknown)
+            if (Value.TypeOfBlob == BlobFile.BlobType.none)
             {
                 await Screen.ShowValidationMessage("BlobFile", new Dictionary<string, string[]>() { { "TypeOfBlobId", new string[] { "Typ přílohy je povinný" } } }, null);
                 return;
@@ -166,7 +166,7 @@ namespace BraviVan.Components
 
             // The dialog closes only when the commit reports success; on failure it stays open for
             // correction.
-            if (await dialog.CommitChanges<BlobFile>(Value))
+            if (await dialog.CommitChanges<BlobFile>([Value]))
             {
                 dialog.HideDialog();
             }
@@ -189,14 +189,14 @@ namespace BraviVan.Components
                 }
                 else
                 {
-                    qryParams = ParamsHelper.CreateQueryParams(null);
+                    qryParams = ParamsHelper.CreateQueryParams();
                     qryParams.QueryName = ((ParamsHelper)Params).QueryName;
                 }
                 qryParams.FileType = ((ParamsHelper)Params).FileType;
                 qryParams.QueryNamespace = "SampleImportFiles";
                 // Only the first returned file is downloaded; an empty result is reported as an
                 // error rather than ignored.
-                BlobFile result = (await Screen.LoadDataAsync<BlobFile>(qryParams, addLimit: true, isExport: true)).FirstOrDefault();
+                BlobFile result = (await Screen.LoadDataAsync<BlobFile>(qryParams)).FirstOrDefault();
                 if (result == null) throw new Exception("No sample data");
                 await Screen.DownloadFileFromStream(result);
             }

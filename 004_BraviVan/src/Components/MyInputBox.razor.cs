@@ -396,7 +396,7 @@ namespace BraviVan.Components
                 bool toset = ((EditFormContext != null) && (PropertyName != null));
                 if (mc != null)
                 {
-                    if (mc.InputType == MyControl.TypeOfInput.inputType)
+                    if (mc.InputType == MyControl.TypeOfInput.stringType)
                     {
                         string sval = (string)Value;
                         // Characters are corrected only when typed, not when a scanner fills the

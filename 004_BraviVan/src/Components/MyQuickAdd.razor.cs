@@ -254,7 +254,7 @@ namespace BraviVan.Components
                         content.CloseComponent();
                         content.CloseElement();
                     }
-                    else if (item.TypeSetting == MyQuickAddSetting.SettingType.stringValue)
+                    else if (item.TypeSetting == MyQuickAddSetting.SettingType.value)
                     {
                         content.OpenElement(81, "div");
                         content.AddAttribute(82, "class", "col");

@@ -291,12 +291,12 @@ namespace BraviVan.Components
         /// Width of dialog
         /// </summary>
         [Parameter]
-        public MyDialog.WidthType Width { get; set; } = MyDialog.WidthType.xl;
+        public MyDialog.WidthType Width { get; set; } = MyDialog.WidthType.extraLarge;
         /// <summary>
         /// Height of dialog
         /// </summary>
         [Parameter]
-        public MyDialog.HeightType Height { get; set; } = MyDialog.HeightType.xl;
+        public MyDialog.HeightType Height { get; set; } = MyDialog.HeightType.full;
         /// <summary>
         /// Is dialog hidden
         /// </summary>

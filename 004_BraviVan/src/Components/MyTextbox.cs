@@ -1,5 +1,4 @@
 using PridaTra;
-using BraviVan.Components.Bases;
 using BraviVan.Models;
 using Microsoft.AspNetCore.Components;
 using Microsoft.AspNetCore.Components.Web;

@@ -223,7 +223,7 @@ namespace BraviVan.Components
 
         #region Status
 
-        private ParamsHelper chstcombo = ParamsHelper.CreateComboEnumParams(GlobalFunctions.BlazorEnum.Stav);
+        private ParamsHelper chstcombo = ParamsHelper.CreateComboEnumParams(GlobalFunctions.BlazorEnum.ZmenitStavPodani);
 
         /// <summary>
         /// Throws if no state is picked in the combo. Hide runs after PodaniExe returns, and
@@ -240,7 +240,7 @@ namespace BraviVan.Components
                     throw new MyException("Vyberte stav");
                 }
 
-                await PodaniExe(GlobalFunctions.AkcePodaniEnum.ZmenaPodani, stavpodani.Id);
+                await PodaniExe(GlobalFunctions.AkcePodaniEnum.ZmenitStav, stavpodani.Id);
                 Hide();
             }
             catch (Exception ex)
@@ -361,12 +361,12 @@ namespace BraviVan.Components
 
         public async Task Dotaz(object itm)
         {
-            await PodaniExe(GlobalFunctions.AkcePodaniEnum.DotazVlastni, null);
+            await PodaniExe(GlobalFunctions.AkcePodaniEnum.Dotaz, null);
         }
 
         public async Task Create(object itm)
         {
-            await PodaniExe(GlobalFunctions.AkcePodaniEnum.VytvorVlastni, null);
+            await PodaniExe(GlobalFunctions.AkcePodaniEnum.Vytvorit, null);
         }
 
         public void SetSend(MyDropdownMenu menu)
@@ -384,7 +384,7 @@ namespace BraviVan.Components
             switch (dd.Id)
             {
                 case "cert":
-                    await PodaniExe(GlobalFunctions.AkcePodaniEnum.PodepsanVlastniCertifikatem, null);
+                    await PodaniExe(GlobalFunctions.AkcePodaniEnum.Odeslat, null);
                     break;
                 case "ds":
                     await Screen.Jsh.GoToUrl("https://info.mojedatovaschranka.cz");
@@ -422,7 +422,7 @@ namespace BraviVan.Components
                 query.AddValue("EIPN", "PodaniId");//..to jsou sloupce bez _, PodaniId a PodaniName
                 query.AddValue("ENPN", "PodaniName");
                 query.AddValue("Akce", (int)akce);
-                if (akce == GlobalFunctions.AkcePodaniEnum.ZmenaPodani)
+                if (akce == GlobalFunctions.AkcePodaniEnum.ZmenitStav)
                 {
                     if (novyStavPodani == null)
                     {

@@ -227,7 +227,7 @@ namespace BraviVan.Components
                         // Clears the selection, which also resets the title to the default.
                         Vybrany = null;
 
-                        if (Creator.TypPodani != TypPodaniEnum.None)
+                        if (Creator.TypPodani != TypPodaniEnum.Neznamy)
                         {
                             // The filter gets the numeric enum value as text; None adds no type
                             // filter.

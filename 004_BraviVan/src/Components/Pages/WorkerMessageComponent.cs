@@ -165,7 +165,7 @@ public class WorkerMessageComponent : ComponentBase
         {
             if (m_Request?.CompleteDate != null && Screen != null)
             {
-                IEnumerable<ApiWorkerMessage> data = await Screen.LoadDataAsync<ApiWorkerMessage>(new WorkerRequestMessageQuery { RequestId = m_Request!.Id });
+                IEnumerable<ApiWorkerMessage> data = await Screen.LoadDataAsync<ApiWorkerMessage>(new WorkerRequestMessageQuery { RequestId = Convert.ToInt32(m_Request!.Id) });
                 Data = data.ToList();
             }
             else

@@ -90,7 +90,7 @@ namespace BraviVan.Components
         }
         public async Task Delete()
         {
-            await Screen.DeleteEntity<BlobFile>(Value, true);
+            await Screen.DeleteEntity(Value, true);
             // Passes true so the caller knows the file was deleted. The close paths pass false.
             await OnCloseClick.InvokeAsync(true);
         }
