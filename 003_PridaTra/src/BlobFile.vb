@@ -218,7 +218,7 @@ Public Class BlobFile
                 Return "Firma"
             ElseIf Me.TypeOfBlob = BlobType.zamestanecSoubor Then
                 Return "Zamestnanec"
-            ElseIf Me.TypeOfBlob = BlobType.uzaverkaSoubor Then
+            ElseIf Me.TypeOfBlob = BlobType.uzivatelCertifikat Then
                 Return "Uzivatel"
             ElseIf Me.TypeOfBlob = BlobType.uzavekaSlozky Then
                 Return "Slozka"

@@ -244,7 +244,7 @@ Public Class GlobalFunctions
             End If
             tempList.Add(Item)
             counter += 1
-            If counter = splitBy Then
+            If counter > splitBy Then
                 counter = 1
             End If
         Next
@@ -725,7 +725,7 @@ Public Class GlobalFunctions
             Dim TargetProperty = GetType(T).GetProperty(SourceProperty.Name, SourceProperty.PropertyType)
             If TargetProperty IsNot Nothing AndAlso TargetProperty.GetSetMethod IsNot Nothing Then
                 If SourceProperty.GetIndexParameters.Length = 0 AndAlso TargetProperty.GetIndexParameters.Length = 0 Then
-                    TargetProperty.SetValue(M, TargetProperty.GetValue(Base, Nothing), Nothing)
+                    TargetProperty.SetValue(M, SourceProperty.GetValue(Base, Nothing), Nothing)
                 End If
             End If
         Next

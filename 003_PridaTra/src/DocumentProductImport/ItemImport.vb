@@ -109,7 +109,7 @@ Namespace DocumentProductImport
                 End If
             End If
             'odvodit tax rate
-            If Not Total Is Nothing AndAlso (TaxRate Is Nothing AndAlso Not Vat Is Nothing) Then
+            If Not ExVat Is Nothing AndAlso (TaxRate Is Nothing AndAlso Not Vat Is Nothing) Then
                 If ExVat <> 0 Then
                     ' Rounded to 2 decimals before scaling, so whole percent, e.g. 20 / 100 gives
                     ' 20.
@@ -164,6 +164,7 @@ Namespace DocumentProductImport
                     Dim PriceWarning As New ItemWarning With {
                             .PropertyName = "UnitPrice"
                         }
+                    Warnings = If(Warnings, New List(Of ItemWarning)).Append(PriceWarning).ToList()
                 End If
             End If
             If Quantity Is Nothing Then
@@ -198,6 +199,7 @@ Namespace DocumentProductImport
                     Dim UPWarning As New ItemWarning With {
                             .PropertyName = "Quantity"
                         }
+                    Warnings = If(Warnings, New List(Of ItemWarning)).Append(UPWarning).ToList()
                 End If
             End If
             'Validovat
