@@ -259,6 +259,11 @@ Public Class BlobFile
         translationErrors = 17
         print = 18
         vyplatniListek = 20
+        emailsend = 21
+        BasicFile = 22
+        Podani = 23
+        EPPDF = 24
+        SubmissionSubmitFormData = 25
         'From eTrzba
         staraPriloha = 1000
         firmaSoubor = 1001

@@ -17,6 +17,7 @@ Public Class CurrentUser
         ZmenaKalendare = 0
         Zalogovat = 1
         Odhlasit = 2
+        ClientIsKnown = 3
     End Enum
     Private _Id As String
     Public Overrides Property Id As String

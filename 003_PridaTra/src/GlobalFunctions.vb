@@ -33,6 +33,14 @@ Public Class GlobalFunctions
         AnoNe = -12
         ImportAction = -13
         ActionEvent = -14
+        AllTextNoChoose = -15
+    End Enum
+
+    ''' <summary>
+    ''' Query names; the name is sent as the query.
+    ''' </summary>
+    Public Enum BlazorData
+        All
     End Enum
 
     Public Enum PdfAction

@@ -6,7 +6,7 @@ using Microsoft.Identity.Client;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
 using PridaTra;
-using BraviVan.Components.MyMessagebox;
+using static BraviVan.Components.MyMessagebox;
 using BraviVan.Login;
 using BraviVan.Models;
 using System.Net.Http.Headers;
@@ -25,6 +25,10 @@ namespace BraviVan.API
 
 
         MyScreenData ScreenData { get; set; }
+        public DataSource(MyScreenData screenData)
+        {
+            ScreenData = screenData;
+        }
         private static bool ErrorShown = false; // Only show first error
 
         public async Task<IEnumerable<T>> GetDataAsync<T>(ParamsHelper pa) where T : ApiDataBase
@@ -88,6 +92,7 @@ namespace BraviVan.API
                 UserToken at = await GetAccessToken();
                 var p = ParamsHelper.CreateQueryParams(default(MyQueryParams));
                 p.QueryNamespace = "UserRequestCount";
+                p.IsCompleted = true;
                 var ret = await GetDataAsyncExe<ApiData>(p, at, ScreenData);
                 // A missing result is turned into an exception so it goes through the same error
                 // display. The method then returns 0.
@@ -386,8 +391,7 @@ namespace BraviVan.API
             }
 
             // For ApiData, each item keeps its own raw JSON in ObjectString. The index walks the
-            // array in step with ret, which holds only if no warning entries were removed above.
-            // If one was, items are paired with the wrong JSON.
+            // array in step with ret, skipping the warning entries that were removed above.
             if (typeof(T).Name == "ApiData")
             {
                 var j = JArray.Parse(json);
@@ -396,6 +400,10 @@ namespace BraviVan.API
                 {
                     if (t is ApiData dat)
                     {
+                        while (((string)j[ind]["Id"])?.Contains("*Warning*") == true)
+                        {
+                            ind++;
+                        }
                         dat.ObjectString = j[ind].ToString();
                         ind++;
                     }
@@ -598,7 +606,7 @@ namespace BraviVan.API
                 // The current page is URL-encoded into the path so that connect can return to it
                 // after login.
                 string returnUri = encoder.Encode(ScreenData.PageUri);
-                ScreenData.Navigate("connect/" + returnUri);
+                ScreenData.Navigate("connect/" + returnUri, (object[])null);
 
 
             }

@@ -128,7 +128,7 @@ namespace BraviVan.API
       {
         throw new ArgumentNullException(nameof(Screen));
       }
-      var requestData = ParamsHelper.CreateQueryParams(null);
+      var requestData = ParamsHelper.CreateQueryParams(default(MyQueryParams));
       requestData.QueryNamespace = "IOWorkerHubAuthorize";
       var list = await Screen.LoadDataAsync<ApiData>(requestData, false, true);
       // Null when the lookup returns no rows; the null then goes into the watoken header.
@@ -144,9 +144,8 @@ namespace BraviVan.API
         {
         foreach(MyGrid grid in Screen.GetGridExe("ApiWorkerRequest"))
           {
-          // Any state other than Removing takes the request out of each grid; only Removing adds
-          // it back.
-          if(e.Request.Completed != WorkerBase.RequestCompleted.Removing)
+          // A finished request is taken out of each grid; a pending one (None) is added.
+          if(e.Request.Completed != ApiWorkerRequest.StatusEnum.None)
             {
             grid.RemoveItems(new List<string>() { e.Request.Id });
             }
@@ -169,7 +168,7 @@ namespace BraviVan.API
           await Diconnect();
           }
 
-        if(e.Request.Completed != WorkerBase.RequestCompleted.Removing)
+        if(e.Request.Completed != ApiWorkerRequest.StatusEnum.None)
           {
           var dialog = Screen.GetScreenDialog("MyRequestCompletedDialog");
           // Closes an already open completion dialog first so only the latest completed request is

@@ -1,8 +1,6 @@
 using Append.Blazor.Printing;
 using PridaTra;
-using BraviVan.Auth;
 using BraviVan.Components;
-using BraviVan.Components.Interfaces;
 using Microsoft.AspNetCore.Authorization;
 using Microsoft.AspNetCore.Components;
 using Microsoft.AspNetCore.Components.Authorization;
@@ -23,6 +21,8 @@ namespace BraviVan.Login
     /// Sign-in page: ensures the user is authenticated, obtains a token, authorizes with the API
     /// and then navigates to the requested page; any failure switches the view to the error layout.
     /// </summary>
+    [Route("/connect")]
+    [Route("/connect/{ReturnPage}")]
     public class ConnectApi : ComponentBase
     {
         [CascadingParameter]

@@ -13,7 +13,7 @@ namespace BraviVan.Login
     public class EditCertificateSetting : ComponentBase
     {
         bool showwarn;
-        ParamsHelper paramcombo = ParamsHelper.CreateComboEnumParams(GlobalFunctions.BlazorEnum.boolparam);
+        ParamsHelper paramcombo = ParamsHelper.CreateComboEnumParams(GlobalFunctions.BlazorEnum.CertSetting);
 
   
         public CertificateSetting Value { get; set; }

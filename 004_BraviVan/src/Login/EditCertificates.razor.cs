@@ -17,7 +17,7 @@ namespace BraviVan.Login
         [CascadingParameter(Name = "Screen")]
         public MyScreenData Screen { get; set; }
 
-        BlobFile.BlobType[] AddedTypes = new BlobFile.BlobType[] { BlobFile.BlobType.Certificate };
+        BlobFile.BlobType[] AddedTypes = new BlobFile.BlobType[] { BlobFile.BlobType.uzivatelCertifikat };
 
         /// <summary>
         /// Throws if the current user's id is not numeric, since the grid needs a long entity id.
@@ -79,7 +79,7 @@ namespace BraviVan.Login
                 __builder2.AddComponentParameter(15, "Title", "Add");
                 __builder2.AddComponentParameter(16, "Image", "plus");
                 __builder2.AddComponentParameter(17, "OnClickButton", Microsoft.AspNetCore.Components.EventCallback.Factory.Create(this, async () => {
-                await files.AddFile("PridatCertifikat",BlobFile.BlobType.SelectionScreen);
+                await files.AddFile("PridatCertifikat",BlobFile.BlobType.none);
                 }
                 ));
                 __builder2.CloseComponent();

@@ -43,7 +43,7 @@ namespace BraviVan.Login
 
                 // EmailMode is read again on every render, so changing the combo switches between
                 // the Microsoft account and server fields without reopening the dialog.
-                if (EmailMode == SendByEnum.ms)
+                if (EmailMode == SendByEnum.Office_365)
                 {
                     if (screen.Token.CurrentUser.MSAccount != null)
                     {
@@ -72,7 +72,7 @@ namespace BraviVan.Login
                     content.CloseElement();
                 }
 
-                if (EmailMode == SendByEnum.smtp)
+                if (EmailMode == SendByEnum.SMTP_server)
                 {
                     content.OpenElement(32, "div");
                     content.AddAttribute(33, "class", "row");
@@ -122,7 +122,7 @@ namespace BraviVan.Login
             }));
             builder.AddComponentParameter(61, "AddedButtons", (RenderFragment<MyScreenData>)(context => buttons =>
             {
-                if (EmailMode == SendByEnum.ms)
+                if (EmailMode == SendByEnum.Office_365)
                 {
                     buttons.OpenComponent<MyButton>(62);
                     buttons.AddComponentParameter(63, "Title", "Refresh");
@@ -169,12 +169,12 @@ namespace BraviVan.Login
             {
                 // SendByMenu holds the mode as a numeric string, for example "1" becomes
                 // (SendByEnum)1. A null Value, an empty string or non-numeric text gives
-                // SendByEnum.no. A number outside the enum is still cast without a check.
+                // the basic mode. A number outside the enum is still cast without a check.
                 if (int.TryParse(Value?.SendByMenu, out int v))
                 {
                     return (SendByEnum)v;
                 }
-                return SendByEnum.no;
+                return SendByEnum.Zakladni;
             }
         }
 
@@ -255,7 +255,7 @@ namespace BraviVan.Login
             }
         }
 
-        ParamsHelper menucombo = ParamsHelper.CreateComboEnumParams(BlazorEnum.NameFile);
+        ParamsHelper menucombo = ParamsHelper.CreateComboEnumParams(BlazorEnum.EmailMode);
         /// <summary>
         /// Re-renders so the account name and the login caption follow a completed sign-in or
         /// sign-out.

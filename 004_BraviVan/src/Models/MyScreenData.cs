@@ -1247,19 +1247,19 @@ namespace BraviVan.Models
             await at.ShowDialog(cap, ParamsArray, dialogAction);
             // Polls every 300 ms until the dialog leaves the open state, so the caller can read
             // Result and CloseArgs.
-            while (at.Status == MyDialog.DialogStatus.open)
+            while (at.IsOpen)
             {
                 await Task.Delay(300);
             }
             return at;
         }
-        public async Task<MyScreenDialog> OpenDialog(string DialogName, object[]? ParamArray) => await OpenDialogExe(default, DialogName, null, ParamArray);
+        public async Task<MyScreenDialog> OpenDialog(string DialogName, params object[]? ParamArray) => await OpenDialogExe(default, DialogName, null, ParamArray);
         public async Task<MyScreenDialog> OpenDialog(string DialogName, string DialogTitle, object[]? ParamArray, bool DisableTitleLocate = false)
             => await OpenDialogExe(default, DialogName, DialogTitle, ParamArray, DisableTitleLocate);
         /// <summary>
         /// The screen dialog is found by the runtime type name of the given component.
         /// </summary>
-        public void CloseDialog(object? Dialog, MyScreenDialog.DiagResult Result = MyScreenDialog.DiagResult.none, object[]? CloseArgs = null)
+        public void CloseDialog(object? Dialog, MyScreenDialog.DiagResult Result = MyScreenDialog.DiagResult.none, params object[]? CloseArgs)
         {
             try
             {
@@ -1580,7 +1580,7 @@ namespace BraviVan.Models
         /// grid with a selection is used, or failing that the first grid (or, with toSelect, the
         /// first grid that has data).
         /// </summary>
-        public async Task<bool> CheckGridKeyDown(string? myDialogId, string? gridId, bool toSelect = false)
+        public async Task<bool> CheckGridKeyDown(string? myDialogId, string? gridId = null, bool toSelect = false)
         {
             var _gridInView = await GetGridsForKeys(myDialogId);
             var gsp = _gridInView.Where(e => e.Value.IsSelectedForKeys).ToList();
@@ -1899,9 +1899,9 @@ namespace BraviVan.Models
                     {
                         if (pdfAction != (GlobalFunctions.PdfAction)(-1))
                         {
-                            if (pdfAction == GlobalFunctions.PdfAction.printFree)
+                            if (pdfAction == GlobalFunctions.PdfAction.Print)
                                 await PrintFileAsync(bf);
-                            else if (pdfAction == GlobalFunctions.PdfAction.isPdf)
+                            else if (pdfAction == GlobalFunctions.PdfAction.Preview)
                                 ShowPDF(bf);
                             else
                                 await DownloadFileFromStream(bf);
@@ -1965,9 +1965,9 @@ namespace BraviVan.Models
             if (options == null)
                 options = new() { IsExport = true, ShowFileType = true, ShowLanguage = true };
             options.IsExport = true;
-            return await RunTaskExe(pa, options, ShowDialog, GlobalFunctions.PdfAction.isPdf);
+            return await RunTaskExe(pa, options, ShowDialog, GlobalFunctions.PdfAction.Preview);
         }
-        public async Task<ExecTaskResult> PrintOrExport(MyQueryParams? pa, string? title = null, bool ShowDialog = false, GlobalFunctions.PdfAction pdf = GlobalFunctions.PdfAction.isPdf)
+        public async Task<ExecTaskResult> PrintOrExport(MyQueryParams? pa, string? title = null, bool ShowDialog = false, GlobalFunctions.PdfAction pdf = GlobalFunctions.PdfAction.Preview)
         {
             if (pa == null)
                 throw new ArgumentNullException(nameof(pa));
@@ -2233,14 +2233,14 @@ namespace BraviVan.Models
                 if (pa == null)
                     throw new ArgumentNullException(nameof(pa));
                 if (pa.FileType == ParamsHelper.FileTypeEnum.none)
-                    if (FileFilterString.IsNothing())
+                    if (GlobalFunctions.IsNothing(FileFilterString))
                         throw new Exception("File type was not set");
                 BlobFile? BfToReturn;
                 // The import dialog is shown again after an error result, so the user can retry
                 // until cancelling or succeeding.
                 do
                 {
-                    var blb = new BlobFile() { TypeOfBlob = BlobFile.BlobType.Import, EntityId = Token.CurrentUser.UserId };
+                    var blb = new BlobFile() { TypeOfBlob = BlobFile.BlobType.importData, EntityId = Token.CurrentUser.UserId };
                     if (OpenLastFile)
                         if (LastImportedFile != null)
                         {
@@ -2376,12 +2376,12 @@ namespace BraviVan.Models
             }
         }
         /// <summary>
-        /// With NoReply mode and no MS account, a login is requested and polled every 100 ms for
+        /// In Office 365 mode with no MS account, a login is requested and polled every 100 ms for
         /// about 60 seconds (600 polls) before it times out.
         /// </summary>
         public async Task CheckEmailLogin()
         {
-            if (Token.CurrentUser.EmailMode == GlobalFunctions.SendByEnum.NoReply)
+            if (Token.CurrentUser.EmailMode == GlobalFunctions.SendByEnum.Office_365)
                 if (Token.CurrentUser.MSAccount == null)
                 {
                     LoginToMSAccount = true;
