@@ -17,7 +17,7 @@ namespace BraviVan.Components
 		private PodaniSettings Settings;
 		private bool DisablePodani => !Screen.Token.CurrentUser.HasPermission("LightSwitchApplication:Podani");
         ParamsHelper DruhCombo = ParamsHelper.CreateComboParams<ApiData>(new PodaniSettingsQuery());
-        ParamsHelper TestCombo = ParamsHelper.CreateComboEnumParams(PridaTra.GlobalFunctions.BlazorEnum.Testovaci);
+        ParamsHelper TestCombo = ParamsHelper.CreateComboEnumParams(PridaTra.GlobalFunctions.BlazorEnum.AnoNe);
         ParamsHelper Param = new NewPodaniQuery();
         PodaniCreator creator;
 		public async Task OnShown(object[] paramArray)

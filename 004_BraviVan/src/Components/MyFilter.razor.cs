@@ -372,7 +372,7 @@ namespace BraviVan.Components
                                         boxes.AddComponentParameter(15, "TypeCombo", MyCombobox.ComboType.filter);
                                         boxes.AddComponentParameter(16, "AutoFill", it.ComboAutoFill);
                                         boxes.AddComponentParameter(17, "FilterParams", Params);
-                                        boxes.AddComponentParameter(18, "ParamName", item.ParamName);
+                                        boxes.AddComponentParameter(18, "ParamName", it.ParamName);
                                         boxes.AddComponentParameter(19, "SelectedIdChanged", EventCallback.Factory.Create<string>(this, val => SelectedChanged(it.ParamName, val, Control.combobox, it.ComboParams)));
                                         boxes.CloseComponent();
                                     }

@@ -47,13 +47,14 @@ namespace BraviVan.Components
         }
 
         /// <summary>
-        /// Called from JavaScript on each edit. It only stores the value; HtmlValueChanged fires
-        /// later, from OnParametersSet, when it sees a difference from the last value sent.
+        /// Called from JavaScript on each edit; it reports the value to the parent at once.
         /// </summary>
         [JSInvokable]
-        public void PellEditorValueChanged(string html)
+        public async Task PellEditorValueChanged(string html)
         {
             HtmlValue = html;
+            m_HtmlValue = html;
+            await HtmlValueChanged.InvokeAsync(html);
         }
 
         private string m_HtmlValue;
