@@ -12,6 +12,7 @@ namespace BraviVan.Components
     /// Screen that loads the BI report record by Id and embeds it into a div through the reportBI
     /// JavaScript helper.
     /// </summary>
+    [Route("/bireport/{Id}")]
     public  class MyBIReport:ComponentBase
     {
         [Parameter] public string Id { get; set; }

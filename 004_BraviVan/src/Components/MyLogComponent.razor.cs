@@ -7,6 +7,7 @@ namespace BraviVan.Components
     /// Change-log screen. A filter for date range and text sits above a grid of EntityLog rows, and
     /// both share logParam.
     /// </summary>
+    [Route("/log")]
     public class MyLogComponent : ComponentBase
     {
         /// <summary>

@@ -12,6 +12,7 @@ namespace BraviVan.Components
     /// Full-screen page that loads one stored file by the Id parameter and hands it to the PDF
     /// viewer.
     /// </summary>
+    [Route("/pdf/{Id}")]
     public class MyPdfPageComponent : ComponentBase
     {
         private MyScreenData Screen;
