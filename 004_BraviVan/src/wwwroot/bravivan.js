@@ -11,7 +11,8 @@
 //   ScreenKeyDown(KeyboardEventArgs e)      keydown, {key, code, location, repeat, shiftKey, ctrlKey, altKey, metaKey, type}
 //   ElementKey(string elementId, string actionName)   keydown on a combobox, input box or dropdown button, e.g.
 //                                           ("<input id>", "OnArrowDown"); the script calls preventDefault then
-//   MenuKey(string key)                     keyup of m, Escape, Enter, Arrow* for the screen menu
+//   MenuKey(string key)                     keyup of m, Escape, Enter, Arrow* for the screen menu, when the keydown
+//                                           went to ScreenKeyDown, not while typing and no dialog is shown
 // Which press goes where:
 //   [data-combobox] (input or toggle button): ArrowUp/ArrowDown -> OnArrowUp/OnArrowDown, Enter -> OnEnter,
 //     Escape -> OnEscape (also ScreenKeyDown when none of the combo's menus is open), F4 -> OnSettings,
@@ -99,6 +100,7 @@
         // focused element, or the dialog's first input when focus is outside the active dialog.
         FocusNextInput(id) {
             let from = id == null ? document.activeElement : byId(id);
+            if (id != null && !from) return false;
             const modal = activeModal();
             let root = (from && from.closest('.modal')) || modal || document.body;
             if (id == null && modal && !(from && modal.contains(from))) { root = modal; from = null; }
@@ -393,14 +395,14 @@
         return null;
     }
 
-    let takenByElement = false;
+    // Menu keys are sent on keyup, and only for presses that went to ScreenKeyDown.
+    let toScreen = false;
     document.addEventListener('keydown', e => {
-        takenByElement = false;
+        toScreen = false;
         if (!screenRef || e.isComposing || /^(Shift|Control|Alt|Meta|AltGraph|Dead|Process|Unidentified)$/.test(e.key)) return;
         const el = e.target instanceof Element ? e.target : null;
         const action = elementAction(el, e);
         if (action) {
-            takenByElement = true;
             // Home/End keep moving the caret; the input box moves focus to its side buttons only if it has them.
             if (e.key !== 'Home' && e.key !== 'End' && action[0] !== 'OnFocusInput') e.preventDefault();
             call(screenRef, 'ElementKey', el.id, action[0]);
@@ -408,13 +410,14 @@
         }
         if (isTyping(el) && !(e.key === 'Escape' || (e.key === 'Enter' && e.shiftKey) || /^F\d{1,2}$/.test(e.key))) return;
         if (el && el.matches('button, a[href], [role=button]') && (e.key === 'Enter' || e.key === ' ') && !e.shiftKey) return;
+        toScreen = true;
         call(screenRef, 'ScreenKeyDown', {
             type: e.type, key: e.key, code: e.code, location: e.location, repeat: e.repeat,
             shiftKey: e.shiftKey, ctrlKey: e.ctrlKey, altKey: e.altKey, metaKey: e.metaKey
         });
     });
     document.addEventListener('keyup', e => {
-        if (!screenRef || takenByElement || isTyping(e.target instanceof Element ? e.target : null) || activeModal()) return;
+        if (!screenRef || !toScreen || isTyping(e.target instanceof Element ? e.target : null) || activeModal()) return;
         if (e.key === 'm' || e.key === 'Escape' || e.key === 'Enter' || e.key.startsWith('Arrow')) call(screenRef, 'MenuKey', e.key);
     });
 
