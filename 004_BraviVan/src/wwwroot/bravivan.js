@@ -21,7 +21,7 @@
 //   button owning a .dropdown-menu[aria-labelledby=id] (MyButton): ArrowUp/ArrowDown -> OnArrowUp/OnArrowDown,
 //     Escape -> CloseDropdown, Enter -> Confirmed while its menu is shown (else the browser's click does the same).
 //   Any other press -> ScreenKeyDown, except: while typing in a field only Escape, Shift+Enter and F1-F12 go on;
-//     Enter/Space on a button or link stay the element's own; bare modifier keys never.
+//     Enter/Space on a button, link or checkbox stay the element's own; bare modifier keys never.
 (function () {
     'use strict';
 
@@ -409,7 +409,7 @@
             if (!action[1]) return;
         }
         if (isTyping(el) && !(e.key === 'Escape' || (e.key === 'Enter' && e.shiftKey) || /^F\d{1,2}$/.test(e.key))) return;
-        if (el && el.matches('button, a[href], [role=button]') && (e.key === 'Enter' || e.key === ' ') && !e.shiftKey) return;
+        if (el && el.matches('button, a[href], [role=button], input[type=checkbox], input[type=radio]') && (e.key === 'Enter' || e.key === ' ') && !e.shiftKey) return;
         toScreen = true;
         call(screenRef, 'ScreenKeyDown', {
             type: e.type, key: e.key, code: e.code, location: e.location, repeat: e.repeat,
