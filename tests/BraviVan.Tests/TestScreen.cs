@@ -10,14 +10,17 @@ namespace BraviVan.Tests;
 
 /// <summary>
 /// A screen for components under test: a signed-in user without an API session, so texts come
-/// back untranslated, and a data API that is not configured.
+/// back untranslated, and no data API.
 /// </summary>
 public static class TestScreen
 {
     public static async Task<MyScreenData> Create(BunitContext ctx)
     {
         ctx.JSInterop.Mode = JSRuntimeMode.Loose;
-        DataSource.API ??= new ApiConfiguration();
+        // The current page script, so the screen asks for no reload; the hub address is never
+        // connected to, as the user has no pending requests.
+        ctx.JSInterop.Setup<string>("bravivan.jsHelper.GetScriptVersion").SetResult("10");
+        DataSource.API ??= new ApiConfiguration() { UriWorkerHub = "http://127.0.0.1:5080/workerhub" };
         var identity = new ClaimsIdentity([new Claim("oid", "test-oid"), new Claim("emails", "tester@example.test")], "test");
         var state = new AuthenticationState(new ClaimsPrincipal(identity));
         await ValidTokens.ObtainToken(state, ctx.JSInterop.JSRuntime);
