@@ -463,7 +463,7 @@ public static partial class Api
             ["Id"] = NextId(), ["UserId"] = c.User.UserId.ToString(), ["UserName"] = c.User.UserName,
             ["EntityName"] = item.EntityName, ["EntityId"] = item.EntityId ?? Str(now, "Id"), ["PodaniId"] = entity == "PodaniBlazor" ? Str(now, "Id") : null,
             ["LogDate"] = DateTimeOffset.Now, ["StndEvent"] = ev, ["StndEventName"] = name,
-            ["LogMessage"] = item.LogMessage ?? $"{entity} {Str(now, "Summary")}", ["ChangedColumns"] = cols, ["Summary"] = name, ["RowVersion"] = "1",
+            ["LogMessage"] = item.LogMessage ?? $"{entity} {Str(now, "Summary")}", ["ChangedColumns"] = cols, ["Summary"] = $"{name} {item.LogMessage ?? Str(now, "Summary")}", ["RowVersion"] = "1",
         });
     }
 

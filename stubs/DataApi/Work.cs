@@ -18,6 +18,7 @@ public class WorkerHub : Hub
         var token = auth?.StartsWith("Bearer ") == true ? auth[7..] : ctx.Request.Query["access_token"].ToString();
         var user = Api.UserOfToken(token) ?? throw new HubException("The access token is missing or has expired");
         await Groups.AddToGroupAsync(Context.ConnectionId, user.UserId.ToString());
+        Console.WriteLine($"hub: {user.Login} connected");
         await base.OnConnectedAsync();
     }
 }
@@ -70,7 +71,7 @@ public static partial class Api
         var e = p.GetString("BlazorEntityName");
         if (e != null) return e;
         var q = (p.QueryName ?? "").Replace("Query", "").ToLowerInvariant();
-        return Types.Keys.FirstOrDefault(k => k == q + "blazor" || k == q) ?? q;
+        return Types.Values.FirstOrDefault(t => t.Name.ToLowerInvariant() == q + "blazor" || t.Name.ToLowerInvariant() == q)?.Name ?? q;
     }
 
     static JObject Blob(string name, byte[] content, Caller c, BlobFile.BlobType type, string result)
@@ -227,7 +228,11 @@ public static partial class Api
             for (int k = 0; k < head.Length && k < cells.Length; k++)
                 if (cells[k].Length > 0 && head[k] != "Id") row[head[k]] = cells[k].Trim('"');
             try { Save(path, row, c); ok++; }
-            catch (ApiError e) { result.AddTaskResult(0, $"Řádek {i}: {e.Message} {e.Body.PropertyName}"); }
+            catch (ApiError e) when (e.Code == 555)
+            {
+                var errors = JsonConvert.DeserializeObject<Dictionary<string, string[]>>(e.Body.PropertyName);
+                result.AddTaskResult(0, $"Řádek {i}: " + string.Join("; ", errors.Select(x => $"{x.Key}: {string.Join(", ", x.Value)}")));
+            }
             catch (Exception e) { result.AddTaskResult(0, $"Řádek {i}: {e.Message}"); }
         }
         result.AddTaskResult(1, $"Importováno řádků: {ok}");
@@ -334,7 +339,7 @@ public static partial class Api
         var user = c.User;
         _ = Task.Run(() => Work(task, req, p, posted, user));
         var bf = new BlobFile { Id = NextId(), FileName = name, RequestAdded = JsonConvert.SerializeObject(req), RowVersion = "1" };
-        bf.AddTaskResult(2, $"Požadavek {req.Id} byl zařazen: {name}");
+        bf.AddTaskResult(1, $"Požadavek {req.Id} byl zařazen: {name}");
         return JObject.FromObject(bf, Json);
     }
 
@@ -364,7 +369,8 @@ public static partial class Api
     {
         lock (Lock)
         {
-            var levels = Table("apiworkermessage").Where(m => Str(m, "RequestId") == req.Id).Select(m => (int)m["Level"]).ToList();
+            var messages = Table("apiworkermessage").Where(m => Str(m, "RequestId") == req.Id).ToList();
+            var levels = messages.Select(m => (int)m["Level"]).ToList();
             req.Completed = levels.Contains(0) ? ApiWorkerRequest.StatusEnum.Err : levels.Contains(-1) ? ApiWorkerRequest.StatusEnum.Warning : ApiWorkerRequest.StatusEnum.OK;
             req.CompleteDate = DateTimeOffset.Now;
             req.Duration = (decimal)(req.CompleteDate.Value - req.RequestDate.Value).TotalSeconds;
@@ -373,7 +379,7 @@ public static partial class Api
             req.IsProcessed = true;
             Table("apinotification").Add(JObject.FromObject(new ApiNotification
             {
-                Id = int.Parse(NextId()), Message = $"{req.WorkerTaskName}: {req.Status}", RequestId = int.Parse(req.Id), Status = (short)req.Completed,
+                Id = int.Parse(NextId()), Message = $"{req.WorkerTaskName}: {Str(messages.LastOrDefault() ?? [], "Message") ?? req.Status}", RequestId = int.Parse(req.Id), Status = (short)req.Completed,
                 RequestDate = req.RequestDate, WorkerTaskId = req.WorkerTaskId, WorkerTaskName = req.WorkerTaskName,
             }, Json).Also(n => { n["UserId"] = u.UserId.ToString(); n["Read"] = false; }));
         }
