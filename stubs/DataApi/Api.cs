@@ -331,7 +331,7 @@ public static partial class Api
         {
             var u = c.User;
             row = path == "currentuser"
-                ? JObject.FromObject(new CurrentUser { Id = id, Email = u.Login, FullName = u.UserName, Language = u.Language, PrintLanguage = u.PrintLanguage, UIColor = u.UIColor, FolderMenu = u.Menu.ToString(), WorkerUser = u.WorkerUser, RowVersion = NewRowVersion() })
+                ? JObject.FromObject(new CurrentUser { Id = id, Email = u.Login, FirstName = u.UserName.Split(' ')[0], LastName = u.UserName.Split(' ', 2).Last(), Language = u.Language, PrintLanguage = u.PrintLanguage, UIColor = u.UIColor, FolderMenu = u.Menu.ToString(), WorkerUser = u.WorkerUser, RowVersion = NewRowVersion() })
                 : JObject.FromObject(new CurrentUserEmail { Id = id, UserName = u.UserName, SendByMenu = ((int)u.EmailMode).ToString(), UserEmail = u.Login, RowVersion = NewRowVersion() });
             Table(path).Add(row);
         }
@@ -489,7 +489,7 @@ public static partial class Api
         u.UIColor = Str(s, "UIColor") ?? u.UIColor;
         if (int.TryParse(Str(s, "FolderMenu"), out var menu)) u.Menu = menu;
         if (int.TryParse(Str(s, "AccountingPeriod"), out var ap)) u.AccountingPeriod = ap;
-        u.UserName = Str(s, "FullName") ?? u.UserName;
+        if (Str(s, "FirstName") is string first && Str(s, "LastName") is string last) u.UserName = first + " " + last;
         u.WorkerUser = Field(s, "WorkerUser")?.Type == JTokenType.Boolean ? (bool)Field(s, "WorkerUser") : u.WorkerUser;
         u.ClientIsNew = false;
     }

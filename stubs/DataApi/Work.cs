@@ -97,13 +97,24 @@ public static partial class Api
         return [.. Encoding.UTF8.GetPreamble(), .. Encoding.UTF8.GetBytes(sb.ToString())];
     }
 
-    /// <summary>Grid export: a CSV of the grid's own query (QueryName moved to QueryNamespace).</summary>
+    /// <summary>The same columns as Csv, as an Excel sheet.</summary>
+    static byte[] Xlsx(List<JObject> rows, IEnumerable<string> header = null)
+    {
+        var cols = header?.ToList() ?? rows.SelectMany(r => r.Properties()).Where(x => x.Value is JValue && !NotExported.Contains(x.Name)).Select(x => x.Name).Distinct().ToList();
+        var sheet = rows.Select(r => cols.ToDictionary(k => k, k => (Field(r, k) as JValue)?.Value)).ToList();
+        if (sheet.Count == 0) sheet.Add(cols.ToDictionary(k => k, k => (object)null));
+        using var ms = new MemoryStream();
+        MiniExcelLibs.MiniExcel.SaveAs(ms, sheet, excelType: MiniExcelLibs.ExcelType.XLSX);
+        return ms.ToArray();
+    }
+
+    /// <summary>Grid export: an Excel sheet of the grid's own query (QueryName moved to QueryNamespace).</summary>
     static JObject GridExport(ParamsHelper p, Caller c)
     {
         var entity = p.GetString("BlazorEntityName");
         p.QueryName = p.QueryNamespace;
         var rows = ExportRows(entity, p, c);
-        var jo = Blob($"{entity}.csv", Csv(rows), c, BlobFile.BlobType.userExport, $"Exportováno řádků: {rows.Count}");
+        var jo = Blob($"{entity}.xlsx", Xlsx(rows), c, BlobFile.BlobType.userExport, $"Exportováno řádků: {rows.Count}");
         jo["ExportedRowCount"] = rows.Count;
         return jo;
     }
@@ -123,6 +134,7 @@ public static partial class Api
         var (ext, content) = type switch
         {
             ParamsHelper.FileTypeEnum.pdf => ("pdf", Pdf(title, rows.Select(r => $"{Str(r, "Id")}  {Str(r, "Summary")}"))),
+            ParamsHelper.FileTypeEnum.xlsx or ParamsHelper.FileTypeEnum.xls => ("xlsx", Xlsx(rows)),
             ParamsHelper.FileTypeEnum.json => ("json", Encoding.UTF8.GetBytes(new JArray(rows).ToString())),
             ParamsHelper.FileTypeEnum.html => ("html", Encoding.UTF8.GetBytes($"<html><body><h3>{title}</h3><ul>{string.Concat(rows.Select(r => $"<li>{System.Net.WebUtility.HtmlEncode(Str(r, "Summary"))}</li>"))}</ul></body></html>")),
             ParamsHelper.FileTypeEnum.xml => ("xml", Encoding.UTF8.GetBytes(new System.Xml.Linq.XElement("Rows", rows.Select(r => new System.Xml.Linq.XElement("Row", new System.Xml.Linq.XAttribute("Id", Str(r, "Id") ?? ""), Str(r, "Summary")))).ToString())),
@@ -161,7 +173,9 @@ public static partial class Api
             var entity = EntityOf(p);
             var cols = Types.TryGetValue(entity.ToLowerInvariant(), out var t)
                 ? t.GetProperties().Where(x => x.CanWrite && !NotExported.Contains(x.Name) && x.Name is not ("Id" or "Summary")).Select(x => x.Name) : [];
-            return [Blob($"{entity}_sample.csv", Encoding.UTF8.GetBytes(string.Join(";", cols) + "\n"), c, BlobFile.BlobType.importData, "Vzor")];
+            return [p.FileType == ParamsHelper.FileTypeEnum.xlsx
+                ? Blob($"{entity}_vzor.xlsx", Xlsx([], cols), c, BlobFile.BlobType.importData, "Vzor")
+                : Blob($"{entity}_vzor.csv", Encoding.UTF8.GetBytes(string.Join(";", cols) + "\n"), c, BlobFile.BlobType.importData, "Vzor")];
         }
         var rows = Table(path).AsEnumerable();
         if (p.QueryName != "One")
@@ -209,24 +223,32 @@ public static partial class Api
             : Row(Guid.NewGuid().ToString(), $"Import of {entity} is not possible", 0);
     }
 
-    /// <summary>Reads a CSV (header = property names, ';' or ',') and saves each row as a record.</summary>
+    /// <summary>Reads an .xlsx or a CSV (';' or ','), header row = property names, and saves each row as a record.</summary>
     static JObject Import(BlobFile bf, ParamsHelper pars, Caller c)
     {
         var entity = pars.GetString("BlazorEntityName") ?? EntityOf(pars);
         var path = entity.ToLowerInvariant();
-        var text = Encoding.UTF8.GetString(bf.FileContent ?? []).TrimStart('\uFEFF');
-        var lines = text.Split('\n').Select(l => l.TrimEnd('\r')).Where(l => l.Length > 0).ToList();
         var result = new BlobFile { Id = NextId(), FileName = bf.FileName, TypeOfBlob = bf.TypeOfBlob, RowVersion = NewRowVersion() };
-        if (lines.Count == 0) { result.AddTaskResult(0, "The file has no rows"); return JObject.FromObject(result, Json); }
-        var sep = lines[0].Contains(';') ? ';' : ',';
-        var head = lines[0].Split(sep);
-        int ok = 0;
-        for (int i = 1; i < lines.Count; i++)
+        List<JObject> rows;
+        var content = bf.FileContent ?? [];
+        if (content.Length > 1 && content[0] == 'P' && content[1] == 'K') // an .xlsx is a zip
+            rows = MiniExcelLibs.MiniExcel.Query(new MemoryStream(content), useHeaderRow: true).Cast<IDictionary<string, object>>()
+                .Select(d => new JObject(d.Where(x => x.Value != null && x.Key != "Id").Select(x => new JProperty(x.Key, Convert.ToString(x.Value, System.Globalization.CultureInfo.InvariantCulture))))).ToList();
+        else
         {
-            var cells = lines[i].Split(sep);
-            var row = new JObject { ["Id"] = "new" };
-            for (int k = 0; k < head.Length && k < cells.Length; k++)
-                if (cells[k].Length > 0 && head[k] != "Id") row[head[k]] = cells[k].Trim('"');
+            var lines = Encoding.UTF8.GetString(content).TrimStart('\uFEFF').Split('\n').Select(l => l.TrimEnd('\r')).Where(l => l.Length > 0).ToList();
+            var sep = lines.FirstOrDefault()?.Contains(';') == true ? ';' : ',';
+            var head = lines.FirstOrDefault()?.Split(sep) ?? [];
+            rows = lines.Skip(1).Select(l => l.Split(sep)).Select(cells => new JObject(head.Zip(cells).Where(x => x.Second.Length > 0 && x.First != "Id")
+                .Select(x => new JProperty(x.First, x.Second.Trim('"'))))).ToList();
+        }
+        rows.RemoveAll(r => !r.HasValues);
+        if (rows.Count == 0) { result.AddTaskResult(0, "Soubor neobsahuje žádné řádky"); return JObject.FromObject(result, Json); }
+        int ok = 0;
+        for (int i = 1; i <= rows.Count; i++)
+        {
+            var row = rows[i - 1];
+            row["Id"] = "new";
             try { Save(path, row, c); ok++; }
             catch (ApiError e) when (e.Code == 555)
             {
