@@ -368,7 +368,7 @@ public static partial class Api
     /// <summary>One step of a task: progress, a worker message row, and a report over the hub.</summary>
     static async Task Step(ApiWorkerRequest req, ApiUser u, int percent, string status, string message, ApiWorkerRequest.StatusEnum level = ApiWorkerRequest.StatusEnum.OK, string blobId = null)
     {
-        await Task.Delay(800);
+        await Task.Delay(1000);
         lock (Lock)
         {
             req.StartDate ??= DateTimeOffset.Now;
@@ -430,13 +430,16 @@ public static partial class Api
     {
         try
         {
+            // The client connects to the hub only once it has seen the request, so work starts a little later.
+            await Task.Delay(1500);
             await Push(req, u);
             switch (task)
             {
                 case 1011: await NewFiling(req, posted, p, u); break;
                 case 1006: await FilingAction(req, p, u); break;
                 default:
-                    await Step(req, u, 50, "Zpracování", $"Úloha {task} zpracována");
+                    await Step(req, u, 30, "Příprava", $"Úloha {task} spuštěna");
+                    await Step(req, u, 70, "Zpracování", $"Úloha {task} zpracována");
                     break;
             }
         }
