@@ -1,0 +1,82 @@
+using System.IO;
+using System.Net;
+using System.Net.Sockets;
+using System.Runtime.CompilerServices;
+using System.Threading;
+using BraviVan.API;
+using BraviVan.Login;
+using BraviVan.Models;
+using Microsoft.Identity.Client;
+
+namespace BraviVan.Tests;
+
+/// <summary>
+/// Tests whose job goes through the data API: they share the one signed-in token, so they run
+/// apart from the parallel tests.
+/// </summary>
+[CollectionDefinition(Name, DisableParallelization = true)]
+public class DataApiCollection
+{
+    public const string Name = "data API";
+}
+
+/// <summary>
+/// The data API stand-in (stubs/DataApi) started once in this process on 127.0.0.1, over a copy of
+/// its data folder, and a screen whose user (anna.novakova@example.test) is signed in to it.
+/// </summary>
+public static class DataApiServer
+{
+    static readonly Lazy<string> Root = new(() => Start());
+    public static string Outbox => Path.Combine(Root.Value, "outbox");
+
+    static string Start([CallerFilePath] string here = "")
+    {
+        var root = Directory.CreateTempSubdirectory("dataapi").FullName;
+        var data = Path.Combine(Path.GetDirectoryName(here), "../../stubs/DataApi/data");
+        Directory.CreateDirectory(Path.Combine(root, "data"));
+        foreach (var f in Directory.GetFiles(data))
+            File.Copy(f, Path.Combine(root, "data", Path.GetFileName(f)));
+        var listener = new TcpListener(IPAddress.Loopback, 0);
+        listener.Start();
+        int port = ((IPEndPoint)listener.LocalEndpoint).Port;
+        listener.Stop();
+        var url = $"http://127.0.0.1:{port}";
+        var main = typeof(DataApi.Api).Assembly.EntryPoint;
+        new Thread(() => main.Invoke(null, [new[] { "--urls", url, "--contentRoot", root, "--Logging:LogLevel:Default", "Warning" }])) { IsBackground = true }.Start();
+        for (int i = 0; i < 300; i++)
+        {
+            try
+            {
+                using var client = new TcpClient("127.0.0.1", port);
+                break;
+            }
+            catch (SocketException)
+            {
+                Thread.Sleep(100);
+            }
+        }
+        DataSource.API = new ApiConfiguration
+        {
+            UriData = url + "/api/",
+            UriWorkerHub = url + "/workerhub",
+            ClientApp = "BraviVan.Tests",
+            ApplicationName = "BraviVan"
+        };
+        return root;
+    }
+
+    /// <summary>A screen as TestScreen makes it, whose token is signed in and logged in to the API.</summary>
+    public static async Task<MyScreenData> Screen(BunitContext ctx)
+    {
+        _ = Root.Value;
+        var screen = await TestScreen.Create(ctx);
+        var signIn = await new PublicClientApplication("Anna Nováková", "anna.novakova@example.test", "test-oid", TimeSpan.FromHours(1))
+            .AcquireTokenInteractive([]).ExecuteAsync(CancellationToken.None);
+        screen.Token.AccessToken = signIn.AccessToken;
+        screen.Token.ValidTo = signIn.ExpiresOn;
+        screen.Token.CurrentUser = null;
+        screen.Token.WorkerCache = null;
+        await ValidTokens.APIAuthorization();
+        return screen;
+    }
+}
