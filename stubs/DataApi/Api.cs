@@ -368,6 +368,8 @@ public static partial class Api
                 return Page(Query("enums", List("Enums." + p.ActionName), p, c), p);
             case "Reminder":
                 return Page(Query("reminder", List("Reminder." + p.QueryName), p, c).Where(r => p.GetString("Version") == null || Str(r, "Inf") == null || Str(r, "Inf") == p.GetString("Version")), p);
+            case "BlobTypes" when p.GetString("AddedTypesString") is string added:
+                return Page(Query("blobtypes", List("BlobTypes").Where(r => added.Split('|').Contains(Str(r, "Id"))), p, c), p);
             case null:
                 return [];
             default:
