@@ -41,7 +41,7 @@ Public Class TerminalStandIn
         If String.IsNullOrEmpty(secureString) Then Throw New ArgumentException("A secure string is needed", NameOf(secureString))
         Dim t As New TerminalStandIn(port, secureString, waitForCardPolls)
         t.Listener.Start()
-        t.Serve()
+        Task.Run(AddressOf t.Serve)
         Return t
     End Function
 
@@ -49,7 +49,7 @@ Public Class TerminalStandIn
         Listener.Close()
     End Sub
 
-    Private Async Sub Serve()
+    Private Async Function Serve() As Task
         While Listener.IsListening
             Dim ctx As HttpListenerContext
             Try
@@ -59,7 +59,7 @@ Public Class TerminalStandIn
             End Try
             Dim unused = Task.Run(Sub() Handle(ctx))
         End While
-    End Sub
+    End Function
 
     Private Sub Handle(ctx As HttpListenerContext)
         Dim code As Integer = 200
