@@ -2,7 +2,9 @@ using BraviVan.Components;
 using BraviVan.Models;
 using Microsoft.JSInterop;
 using PridaTra;
+using System.IO;
 using static BraviVan.Components.MyMessagebox;
+using BraviVan.Models;
 
 namespace BraviVan.Tests;
 
@@ -33,5 +35,91 @@ public class FilesTests : BunitContext
         await grid.InvokeAsync(() => grid.Find("button[title=Odstranit]").Click());
         grid.WaitForAssertion(() => Assert.DoesNotContain("priloha.bin", grid.Markup), TimeSpan.FromSeconds(10));
         Assert.Empty(await screen.LoadDataAsync<BlobFile>(new BlobFileQuery { EntityId = 4711 }));
+    }
+
+    [Fact]
+    public async Task AnEMailWithAPickedContactTheTypedBodyAndTheAttachmentLandsInTheOutbox()
+    {
+        var screen = await DataApiServer.Screen(this);
+        var before = Directory.Exists(DataApiServer.Outbox) ? Directory.GetFiles(DataApiServer.Outbox).Length : 0;
+        var dialog = Render<MySendEmailDialog>(p => p.AddCascadingValue("Screen", screen));
+        var file = new BlobFile { Id = "77", FileName = "faktura.pdf", FileContent = [37, 80, 68, 70], IsNew = false };
+        Task closed = null;
+        await dialog.InvokeAsync(() => { closed = screen.OpenDialog("MySendEmailDialog", "Odeslat", [file]); });
+
+        dialog.WaitForElement("button[title=Přidat]");
+        await dialog.InvokeAsync(() => dialog.Find("button[title=Přidat]").Click());
+        dialog.WaitForAssertion(() => Assert.Contains("jan.dvorak@example.test", dialog.Markup), TimeSpan.FromSeconds(10));
+        await dialog.InvokeAsync(() => dialog.FindAll("tr").First(r => r.TextContent.Contains("jan.dvorak")).QuerySelector("span.oi-plus").Click());
+        dialog.WaitForAssertion(() => Assert.Contains(JSInterop.Invocations["bravivan.jsHelper.SetInputValue"], i => "jan.dvorak@example.test".Equals(i.Arguments[1])));
+        var editor = dialog.FindComponent<MyTextEditor>();
+        await editor.InvokeAsync(() => editor.Instance.PellEditorValueChanged("<p>Dobrý den, posílám fakturu.</p>"));
+        await dialog.InvokeAsync(() => dialog.Find("button[title=Poslat]").Click());
+
+        await closed.WaitAsync(TimeSpan.FromSeconds(10));
+        var mail = File.ReadAllText(Directory.GetFiles(DataApiServer.Outbox).OrderBy(f => File.GetLastWriteTimeUtc(f)).Last());
+        Assert.Equal(before + 1, Directory.GetFiles(DataApiServer.Outbox).Length);
+        Assert.Contains("To: jan.dvorak@example.test", mail);
+        Assert.Contains(Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes("<p>Dobrý den, posílám fakturu.</p>")), mail.Replace("\r\n", ""));
+        Assert.Contains(Convert.ToBase64String(file.FileContent), mail);
+    }
+
+    [Fact]
+    public async Task AStoredPdfShowsInTheViewerPrintsAndOpensInANewTab()
+    {
+        var screen = await DataApiServer.Screen(this);
+        JSInterop.Setup<bool>("bravivan.jsHelper.GetPdfSupport").SetResult(true);
+        screen.BrowserWidth = 1200;
+        byte[] pdf = [37, 80, 68, 70, 45, 49, 46, 52];
+        var stored = await screen.SubmitChanges(new BlobFile { FileName = "vypis.pdf", FileContent = pdf, EntityId = 1, TypeOfBlob = BlobFile.BlobType.report });
+        var inline = "data:application/pdf;base64," + Convert.ToBase64String(pdf);
+        var dialog = Render<MyPdfDialog>(p => p.AddCascadingValue("Screen", screen));
+        // as a list row hands it over: without its content, which the dialog fetches
+        await dialog.InvokeAsync(() => screen.ShowPDF(new BlobFile { Id = stored.Id, FileName = "vypis.pdf", FileContent = [], IsNew = false }));
+
+        dialog.WaitForAssertion(() => Assert.Equal(inline, dialog.Find("iframe").GetAttribute("src")), TimeSpan.FromSeconds(10));
+        await dialog.InvokeAsync(() => dialog.Find("button[title=Tisk]").Click());
+        var print = (Append.Blazor.Printing.PrintOptions)JSInterop.Invocations["print"].Single().Arguments[0];
+        Assert.Equal((Convert.ToBase64String(pdf), true), (print.Printable, print.Base64));
+        await dialog.InvokeAsync(() => dialog.Find("button[title='Nové okno']").Click());
+        Assert.EndsWith("/pdf/" + stored.Id, (string)JSInterop.Invocations["bravivan.jsHelper.GoToUrl"].Single().Arguments[0]);
+
+    }
+}
+
+[Collection(DataApiCollection.Name)]
+public class FileRulesTests : BunitContext
+{
+    [Theory]
+    [InlineData("logo.png", MyFileBox.FileBoxMode.grid, ".jpeg,.jpg,.png,.bmp")]
+    [InlineData("podpis.p12", MyFileBox.FileBoxMode.grid, ".p12,.pfx,.pkcs12")]
+    [InlineData("podpis.p12", MyFileBox.FileBoxMode.import, ".p12,.pfx,.pkcs12,.zip")]
+    public async Task TheFilePickerOffersTheTypesOfTheFileItReplaces(string name, MyFileBox.FileBoxMode mode, string accept)
+    {
+        var screen = await DataApiServer.Screen(this);
+        var box = Render<MyFileBox>(p => p
+            .AddCascadingValue("Screen", screen)
+            .Add(b => b.ModeOfFileBox, mode)
+            .Add(b => b.DefaultFile, new BlobFile { FileName = name }));
+        Assert.Equal(accept, box.Find("input[type=file]").GetAttribute("accept"));
+    }
+
+    [Theory]
+    [InlineData("vypis.pdf", 1000, true, "iframe")]
+    [InlineData("vypis.pdf", 1500000, true, "PDFContentTooLarge")]
+    [InlineData("tabulka.xlsx", 1000, true, "NoPDFContent")]
+    [InlineData("vypis.pdf", 1000, false, "Otevrit")]
+    public async Task APdfUnder1500000BytesShowsInlineWhereTheBrowserCan(string name, int size, bool browserShowsPdf, string shown)
+    {
+        var screen = await DataApiServer.Screen(this);
+        screen.BrowserWidth = 1200;
+        JSInterop.Setup<bool>("bravivan.jsHelper.GetPdfSupport").SetResult(browserShowsPdf);
+        var viewer = Render<MyPdfViewer>(p => p
+            .AddCascadingValue("Screen", screen)
+            .Add(v => v.File, new BlobFile { FileName = name, FileContent = new byte[size] }));
+        if (shown == "iframe")
+            Assert.StartsWith("data:application/pdf;base64,", viewer.Find("iframe").GetAttribute("src"));
+        else
+            Assert.Contains(screen.Locate(shown), viewer.Markup);
     }
 }
