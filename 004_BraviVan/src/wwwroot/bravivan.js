@@ -411,6 +411,8 @@
         if (isTyping(el) && !(e.key === 'Escape' || (e.key === 'Enter' && e.shiftKey) || /^F\d{1,2}$/.test(e.key))) return;
         if (el && el.matches('button, a[href], [role=button], input[type=checkbox], input[type=radio]') && (e.key === 'Enter' || e.key === ' ') && !e.shiftKey) return;
         toScreen = true;
+        // A shortcut may move focus into a field at once (e.g. "f" to the filter); the letter must not land there.
+        if (printable(e) && e.key !== ' ' && !isTyping(el)) e.preventDefault();
         call(screenRef, 'ScreenKeyDown', {
             type: e.type, key: e.key, code: e.code, location: e.location, repeat: e.repeat,
             shiftKey: e.shiftKey, ctrlKey: e.ctrlKey, altKey: e.altKey, metaKey: e.metaKey
