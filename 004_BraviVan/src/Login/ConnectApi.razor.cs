@@ -187,35 +187,39 @@ namespace BraviVan.Login
                 await ShowStatus("checking authentication state");
                 var state = await authenticationStateTask;
                 
-                // An unauthenticated user goes to interactive sign-in; the page returns and leaves
-                // the result to the auth state provider.
+                // An unauthenticated user goes to interactive sign-in, and the page goes on with
+                // the state the auth state provider then gives.
                 if (!state.User.Identity.IsAuthenticated)
                 {
                     await ShowStatus("redirecting");
+                    await ConState(ReturnPage ?? "/");
 
                     var result = await authService.SignInInteractively(System.Threading.CancellationToken.None);
                     AuthStateProvider.Login(result);
-
-                    return;
+                    state = await AuthStateProvider.GetAuthenticationStateAsync();
                 }
 
                 await ShowStatus("obtaining token");
                 Token = await ValidTokens.ObtainToken(state, JSRuntime);
 
-                // No usable token is handled like an unauthenticated user rather than as an error.
+                // No usable token is handled like an unauthenticated user rather than as an error;
+                // a second sign-in for the same page in a row counts as a redirect loop (ConState).
                 if (Token == null)
                 {
                     await ShowStatus("obtaining token failed - redirecting");
+                    await ConState(ReturnPage ?? "/");
                     var result = await authService.SignInInteractively(System.Threading.CancellationToken.None);
                     AuthStateProvider.Login(result);
-
-                    return;
+                    Token = await ValidTokens.ObtainToken(await AuthStateProvider.GetAuthenticationStateAsync(), JSRuntime);
                 }
 
                 await ShowStatus("user authorization");
                 // Authorization must succeed before navigation; an UnauthorizedAccessException
                 // from here ends in the access-denied message below.
                 await ValidTokens.APIAuthorization();
+                // Signed in and known to the API: the redirects recorded for the loop check end here.
+                if (Token?.CurrentUser != null)
+                    await ValidTokens.RemoveLocalStorageItem(JSRuntime, ConnectionStateName);
 
                 // The return page arrives URL-encoded; it is decoded and then limited to this
                 // application's base address, with "/" when none is given.
