@@ -926,7 +926,8 @@ namespace BraviVan.Models
         public event EventHandler? OnLogOut;
         /// <summary>
         /// When there is no access token, one is obtained and the API is authorized. Failures are
-        /// swallowed and return null.
+        /// swallowed and return null, and so does a sign-in that has expired (the caller then
+        /// goes to connect).
         /// </summary>
         public async Task<Login.UserToken?> GetToken()
         {
@@ -935,7 +936,8 @@ namespace BraviVan.Models
             {
                 try
                 {
-                    await Login.ValidTokens.ObtainToken(AuthState, Jsh.JSRuntime);
+                    if (await Login.ValidTokens.ObtainToken(AuthState, Jsh.JSRuntime) == null)
+                        return null;
                     await Login.ValidTokens.APIAuthorization();
                     return Login.ValidTokens.GetToken(AuthState);
 
