@@ -11,6 +11,7 @@
 //   ScreenKeyDown(KeyboardEventArgs e)      keydown, {key, code, location, repeat, shiftKey, ctrlKey, altKey, metaKey, type}
 //   ElementKey(string elementId, string actionName)   keydown on a combobox, input box or dropdown button, e.g.
 //                                           ("<input id>", "OnArrowDown"); the script calls preventDefault then
+//                                           (not for Home, End and OnFocusInput)
 //   MenuKey(string key)                     keyup of m, Escape, Enter, Arrow* for the screen menu, when the keydown
 //                                           went to ScreenKeyDown, not while typing and no dialog is shown
 // Which press goes where:
@@ -22,6 +23,7 @@
 //     Escape -> CloseDropdown, Enter -> Confirmed while its menu is shown (else the browser's click does the same).
 //   Any other press -> ScreenKeyDown, except: while typing in a field only Escape, Shift+Enter and F1-F12 go on;
 //     Enter/Space on a button, link or checkbox stay the element's own; bare modifier keys never.
+//   Escape while a combo filter is open reaches MyScreen as ScreenKeyDown, which calls Screen.ComboFilterClose().
 (function () {
     'use strict';
 
