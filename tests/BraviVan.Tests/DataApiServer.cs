@@ -6,6 +6,10 @@ using System.Threading;
 using BraviVan.API;
 using BraviVan.Login;
 using BraviVan.Models;
+using Microsoft.AspNetCore.Components;
+using Microsoft.AspNetCore.Components.Authorization;
+using Microsoft.Extensions.DependencyInjection;
+using System.Security.Claims;
 using Microsoft.Identity.Client;
 
 namespace BraviVan.Tests;
@@ -65,18 +69,25 @@ public static class DataApiServer
         return root;
     }
 
-    /// <summary>A screen as TestScreen makes it, whose token is signed in and logged in to the API.</summary>
+    /// <summary>
+    /// A screen as TestScreen makes it, made once its token is signed in and logged in to the API,
+    /// as MyScreen does.
+    /// </summary>
     public static async Task<MyScreenData> Screen(BunitContext ctx)
     {
         _ = Root.Value;
-        var screen = await TestScreen.Create(ctx);
+        ctx.JSInterop.Mode = JSRuntimeMode.Loose;
+        ctx.JSInterop.Setup<string>("bravivan.jsHelper.GetScriptVersion").SetResult("10");
+        var state = new AuthenticationState(new ClaimsPrincipal(new ClaimsIdentity([new Claim("oid", "test-oid"), new Claim("emails", "tester@example.test")], "test")));
+        await ValidTokens.ObtainToken(state, ctx.JSInterop.JSRuntime);
+        var token = ValidTokens.GetToken(state);
         var signIn = await new PublicClientApplication("Anna Nováková", "anna.novakova@example.test", "test-oid", TimeSpan.FromHours(1))
             .AcquireTokenInteractive([]).ExecuteAsync(CancellationToken.None);
-        screen.Token.AccessToken = signIn.AccessToken;
-        screen.Token.ValidTo = signIn.ExpiresOn;
-        screen.Token.CurrentUser = null;
-        screen.Token.WorkerCache = null;
+        token.AccessToken = signIn.AccessToken;
+        token.ValidTo = signIn.ExpiresOn;
+        token.CurrentUser = null;
+        token.WorkerCache = null;
         await ValidTokens.APIAuthorization();
-        return screen;
+        return new MyScreenData(ctx.Services.GetRequiredService<NavigationManager>(), ctx.JSInterop.JSRuntime, state) { PageUri = "test" };
     }
 }
