@@ -3,6 +3,7 @@ using BraviVan.Components;
 using BraviVan.Login;
 using BraviVan.Models;
 using PridaTra;
+using Microsoft.AspNetCore.Components;
 
 namespace BraviVan.Tests;
 
@@ -64,5 +65,38 @@ public class VersionLabelTests : BunitContext
             .Add(v => v.AssemblyName, new AssemblyName("Ucetnictvi, Version=2.5.17.0")));
         Assert.Contains(text, label.Find("span").TextContent);
         Assert.Equal("color:" + colour + ";", label.Find("span").GetAttribute("style"));
+    }
+}
+
+[Collection(DataApiCollection.Name)]
+public class RequestsTests : BunitContext
+{
+    [Fact]
+    public async Task AQueuedTaskMovesTheBadgeAndItsCompletionOpensTheDialogWithItsMessages()
+    {
+        var screen = await DataApiServer.Screen(this);
+        var header = Render(b =>
+        {
+            b.OpenComponent<CascadingValue<MyScreenData>>(0);
+            b.AddAttribute(1, "Name", "Screen");
+            b.AddAttribute(2, "Value", screen);
+            b.AddAttribute(3, "ChildContent", (RenderFragment)(c =>
+            {
+                c.OpenComponent<MyHubClientNotification>(4);
+                c.CloseComponent();
+                c.OpenComponent<MyRequestCompletedDialog>(5);
+                c.CloseComponent();
+            }));
+            b.CloseComponent();
+        });
+        var task = new MyQueryParams();
+        task.AddValue("WorkerTaskId", 1000);
+
+        await header.InvokeAsync(() => screen.ExecTask(task));
+        header.WaitForAssertion(() => Assert.Equal("1", header.Find("span[style='font-weight:bolder;']").TextContent), TimeSpan.FromSeconds(5));
+        Assert.Empty(header.FindAll(".modal"));
+        header.WaitForAssertion(() => Assert.Contains("Úloha 1000 zpracována", header.Markup), TimeSpan.FromSeconds(15));
+        Assert.Contains("Odeslání zprávy", header.Find(".modal").TextContent);
+        Assert.Equal(0, screen.Token.WorkerCache.UserRequestsCount);
     }
 }
