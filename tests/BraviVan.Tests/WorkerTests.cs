@@ -4,6 +4,7 @@ using BraviVan.Login;
 using BraviVan.Models;
 using PridaTra;
 using Microsoft.AspNetCore.Components;
+using Bunit.Rendering;
 
 namespace BraviVan.Tests;
 
@@ -74,8 +75,40 @@ public class RequestsTests : BunitContext
     [Fact]
     public async Task AQueuedTaskMovesTheBadgeAndItsCompletionOpensTheDialogWithItsMessages()
     {
+        var (screen, header) = await Header();
+        var task = new MyQueryParams();
+        task.AddValue("WorkerTaskId", 1000);
+
+        await header.InvokeAsync(() => screen.ExecTask(task));
+        header.WaitForAssertion(() => Assert.Equal("1", header.Find("span[style='font-weight:bolder;']").TextContent), TimeSpan.FromSeconds(5));
+        Assert.Empty(header.FindAll(".modal"));
+        header.WaitForAssertion(() => Assert.Contains("Úloha 1000 zpracována", header.Markup), TimeSpan.FromSeconds(15));
+        Assert.Contains("Odeslání zprávy", header.Find(".modal").TextContent);
+        Assert.Equal(0, screen.Token.WorkerCache.UserRequestsCount);
+    }
+
+    [Fact]
+    public async Task AFinishedTasksNoticeShowsUnderTheBellAndOpensItsRequest()
+    {
+        var (screen, header) = await Header();
+        var task = new MyQueryParams();
+        task.AddValue("WorkerTaskId", 1004);
+        await header.InvokeAsync(() => screen.ExecTask(task));
+        header.WaitForAssertion(() => Assert.Contains("Úloha 1004 zpracována", header.Markup), TimeSpan.FromSeconds(15));
+        await header.InvokeAsync(() => screen.GetScreenDialog("MyRequestCompletedDialog").HideDialog());
+
+        await screen.ApiDataSource.RefreshCurrentUser();
+        header.Render();
+        await header.InvokeAsync(() => header.Find("span.oi-bell").ParentElement.Click());
+        header.WaitForAssertion(() => Assert.Contains("DZDPN: Úloha 1004 zpracována", header.Find(".dropdown-menu.show").TextContent), TimeSpan.FromSeconds(5));
+        await header.InvokeAsync(() => header.FindAll(".dropdown-menu.show td").First(td => td.TextContent == "DZDPN: Úloha 1004 zpracována").Click());
+        header.WaitForAssertion(() => Assert.Contains("Úloha 1004 zpracována", header.Find(".modal").TextContent), TimeSpan.FromSeconds(5));
+    }
+
+    async Task<(MyScreenData, IRenderedComponent<ContainerFragment>)> Header()
+    {
         var screen = await DataApiServer.Screen(this);
-        var header = Render(b =>
+        return (screen, Render(b =>
         {
             b.OpenComponent<CascadingValue<MyScreenData>>(0);
             b.AddAttribute(1, "Name", "Screen");
@@ -86,17 +119,10 @@ public class RequestsTests : BunitContext
                 c.CloseComponent();
                 c.OpenComponent<MyRequestCompletedDialog>(5);
                 c.CloseComponent();
+                c.OpenComponent<MyUserNotifications>(6);
+                c.CloseComponent();
             }));
             b.CloseComponent();
-        });
-        var task = new MyQueryParams();
-        task.AddValue("WorkerTaskId", 1000);
-
-        await header.InvokeAsync(() => screen.ExecTask(task));
-        header.WaitForAssertion(() => Assert.Equal("1", header.Find("span[style='font-weight:bolder;']").TextContent), TimeSpan.FromSeconds(5));
-        Assert.Empty(header.FindAll(".modal"));
-        header.WaitForAssertion(() => Assert.Contains("Úloha 1000 zpracována", header.Markup), TimeSpan.FromSeconds(15));
-        Assert.Contains("Odeslání zprávy", header.Find(".modal").TextContent);
-        Assert.Equal(0, screen.Token.WorkerCache.UserRequestsCount);
+        }));
     }
 }
