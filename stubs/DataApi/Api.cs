@@ -225,7 +225,7 @@ public static partial class Api
             case "apidata":
                 return ApiDataGet(p, c);
             case "entitysetting" when p.QueryName == "EntitySetting":
-                return EntitySettings(p.GetString("EntityNames"));
+                return EntitySettings(p.GetString("EntityNames") ?? p.GetString("EntityName"));
             case "blobfile" when p.QueryName == "GridExport":
                 return [GridExport(p, c)];
             case "blobfile" when p.QueryNamespace == ParamsHelper.PrintOrExport:
