@@ -1,5 +1,6 @@
 using System.IO;
 using System.Net;
+using System.Reflection;
 using System.Net.Sockets;
 using System.Runtime.CompilerServices;
 using System.Threading;
@@ -88,6 +89,13 @@ public static class DataApiServer
         token.CurrentUser = null;
         token.WorkerCache = null;
         await ValidTokens.APIAuthorization();
+        // Screens of other tests, made without the API, leave the one shared worker hub client
+        // failed (CreateFails) or without a hub ticket; this screen gets a client of its own.
+        var hub = typeof(WorkerHubClient);
+        if (hub.GetProperty("Instance", BindingFlags.NonPublic | BindingFlags.Static).GetValue(null) is WorkerHubClient old)
+            await old.DisposeAsync();
+        hub.GetProperty("Instance", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, null);
+        hub.GetField("CreateFails", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, false);
         return new MyScreenData(ctx.Services.GetRequiredService<NavigationManager>(), ctx.JSInterop.JSRuntime, state) { PageUri = "test" };
     }
 }
