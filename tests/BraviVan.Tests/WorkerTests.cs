@@ -105,6 +105,21 @@ public class RequestsTests : BunitContext
         header.WaitForAssertion(() => Assert.Contains("Úloha 1004 zpracována", header.Find(".modal").TextContent), TimeSpan.FromSeconds(5));
     }
 
+    [Fact]
+    public async Task TheActiveRequestsListHoldsAQueuedTaskUntilItFinishes()
+    {
+        var (screen, header) = await Header();
+        var list = Render<MyRequestsDialog>(p => p.AddCascadingValue("Screen", screen));
+        await list.InvokeAsync(() => { _ = screen.OpenDialog("MyRequestsDialog", "Test", [true]); });
+        list.WaitForElement("tbody");
+        var task = new MyQueryParams();
+        task.AddValue("WorkerTaskId", 1013);
+
+        await list.InvokeAsync(() => screen.ExecTask(task));
+        list.WaitForAssertion(() => Assert.Contains("Import dat", list.Find("tbody").TextContent), TimeSpan.FromSeconds(5));
+        list.WaitForAssertion(() => Assert.DoesNotContain("Import dat", list.Find("tbody").TextContent), TimeSpan.FromSeconds(15));
+    }
+
     async Task<(MyScreenData, IRenderedComponent<ContainerFragment>)> Header()
     {
         var screen = await DataApiServer.Screen(this);
