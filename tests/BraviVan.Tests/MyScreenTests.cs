@@ -1,0 +1,75 @@
+using BraviVan.Components;
+using BraviVan.Login;
+using BraviVan.Models;
+using Bunit.TestDoubles;
+using Microsoft.AspNetCore.Components;
+using Microsoft.AspNetCore.Components.Authorization;
+using Microsoft.Extensions.DependencyInjection;
+using Microsoft.Identity.Client;
+using System.Security.Claims;
+using System.Threading;
+using static BraviVan.Components.MyMessagebox;
+
+namespace BraviVan.Tests;
+
+[Collection(DataApiCollection.Name)]
+public class MyScreenTests : BunitContext
+{
+    static Task<AuthenticationState> SignedIn() => Task.FromResult(new AuthenticationState(new ClaimsPrincipal(
+        new ClaimsIdentity([new Claim("oid", "test-oid"), new Claim("emails", "tester@example.test")], "test"))));
+
+    [Fact]
+    public async Task ASignedInPageGetsItsScreenWithTheBrowserWidthAndAnswersTheMessageBox()
+    {
+        await DataApiServer.Screen(this);
+        JSInterop.Setup<int>("bravivan.screen.attach", _ => true).SetResult(1280);
+        MyScreenData screen = null;
+        var cut = Render<MyScreen>(p => p
+            .AddCascadingValue(SignedIn())
+            .Add(s => s.OnInit, (MyScreenData s) => screen = s)
+            .Add(s => s.Content, s => b => b.AddMarkupContent(0, "<p id=\"content\">list</p>")));
+
+        cut.WaitForAssertion(() => Assert.Equal(1280, screen?.BrowserWidth), TimeSpan.FromSeconds(5));
+        Assert.NotNull(cut.Find("#content"));
+        var answer = screen.ShowMessageBoxWithResult("Smazat", "Smazat adresu?", MessageBoxButtons.yesno);
+        cut.WaitForAssertion(() => Assert.Contains("Smazat adresu?", cut.Markup));
+        cut.FindAll(".modal-footer button")[0].Click();
+        Assert.Equal(MessageBoxResults.yes, await answer.WaitAsync(TimeSpan.FromSeconds(5)));
+    }
+
+    [Theory]
+    [InlineData(true, "http://localhost/log")]
+    [InlineData(false, "http://localhost/connect/log")]
+    public void ASignedOutPageShowsItsNotAuthorizedContentOrGoesToConnectAndBack(bool hasNotAuthorized, string landed)
+    {
+        JSInterop.Mode = JSRuntimeMode.Loose;
+        var nav = Services.GetRequiredService<BunitNavigationManager>();
+        nav.NavigateTo("log");
+        var cut = Render<MyScreen>(p =>
+        {
+            p.AddCascadingValue(Task.FromResult(new AuthenticationState(new ClaimsPrincipal(new ClaimsIdentity()))));
+            if (hasNotAuthorized)
+                p.Add(s => s.NotAuthorized, b => b.AddMarkupContent(0, "<p>sign in first</p>"));
+        });
+
+        Assert.Equal(landed, nav.Uri);
+        Assert.Equal(hasNotAuthorized, cut.Markup.Contains("sign in first"));
+    }
+
+    [Fact]
+    public async Task LogoutSignsOutAndGoesToConnect()
+    {
+        JSInterop.Mode = JSRuntimeMode.Loose;
+        var client = new PublicClientApplication("Anna Nováková", "anna.novakova@example.test", "test-oid", TimeSpan.FromHours(1));
+        var provider = new MyAuthenticationStateProvider();
+        Services.AddSingleton(provider);
+        Services.AddSingleton(new AuthService(client, "B2C_1_signin", ["api"]));
+        provider.Login(await client.AcquireTokenInteractive([]).ExecuteAsync(CancellationToken.None));
+
+        Render<Logout>();
+
+        Assert.False((await provider.GetAuthenticationStateAsync()).User.Identity.IsAuthenticated);
+        Assert.Empty(await client.GetAccountsAsync());
+        Assert.Equal("http://localhost/connect", Services.GetRequiredService<NavigationManager>().Uri);
+    }
+}
