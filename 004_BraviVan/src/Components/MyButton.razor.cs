@@ -507,6 +507,7 @@ namespace BraviVan.Components
                         {
                             showDynamicPopup = true;
                             Result = MessageBoxResults.none;
+                            StateHasChanged();
                             // Waits until OnMessageBoxEnd stores an answer. Result is reset to
                             // none just before, so an earlier answer cannot end the wait at once.
                             while (Result == MessageBoxResults.none)
@@ -559,6 +560,7 @@ namespace BraviVan.Components
                 // The menu closes before the callbacks run. They run in the order OnClick,
                 // OnClickButton, OnClickDropdown.
                 ShowDropdown = false;
+                StateHasChanged();
                 await Screen.Jsh.BlurElement(Id);
                 await OnClick.InvokeAsync(item.DropdownCaption);
                 await OnClickButton.InvokeAsync();
