@@ -1,5 +1,12 @@
 using BraviVan.Login;
 using Bunit.TestDoubles;
+using Bunit.Rendering;
+using BraviVan.API;
+using BraviVan.Components;
+using BraviVan.Models;
+using Microsoft.AspNetCore.Components;
+using PridaTra;
+using static PridaTra.GlobalFunctions;
 using Microsoft.AspNetCore.Components.Authorization;
 using Microsoft.Extensions.DependencyInjection;
 using Microsoft.Identity.Client;
@@ -10,11 +17,13 @@ namespace BraviVan.Tests;
 [Collection(DataApiCollection.Name)]
 public class AccountTests : BunitContext
 {
+    readonly AuthService SignIn = new(new PublicClientApplication("Anna Nováková", "anna.novakova@example.test", "test-oid", TimeSpan.FromHours(1)), "B2C_1_signin", ["api"]);
+
     public AccountTests()
     {
         this.AddAuthorization();
         Services.AddSingleton(new MyAuthenticationStateProvider());
-        Services.AddSingleton(new AuthService(new PublicClientApplication("Anna Nováková", "anna.novakova@example.test", "test-oid", TimeSpan.FromHours(1)), "B2C_1_signin", ["api"]));
+        Services.AddSingleton(SignIn);
     }
 
     [Theory]
@@ -70,5 +79,117 @@ public class AccountTests : BunitContext
         var token = screen.Token;
         var other = new AuthenticationState(new ClaimsPrincipal(new ClaimsIdentity([new Claim("oid", oid), new Claim("emails", "x@example.test")], "test")));
         Assert.Equal(kept, ValidTokens.GetToken(other) == token);
+        await DataApiServer.Screen(this);
+    }
+
+    static async Task Type(IRenderedComponent<ContainerFragment> cut, string caption, string text)
+    {
+        var id = cut.FindAll("label").First(l => l.TextContent == caption).GetAttribute("for");
+        await cut.InvokeAsync(() => cut.Find($"[id='{id}'] input").Input(text));
+        await cut.InvokeAsync(() => cut.Find($"[id='{id}'] input").FocusOut());
+    }
+
+    async Task<IRenderedComponent<ContainerFragment>> Edit<T>(MyScreenData screen, object value) where T : IComponent
+    {
+        var dialog = Render(b =>
+        {
+            b.OpenComponent<CascadingValue<MyScreenData>>(0);
+            b.AddAttribute(1, "Name", "Screen");
+            b.AddAttribute(2, "Value", screen);
+            b.AddAttribute(3, "ChildContent", (RenderFragment)(c => { c.OpenComponent<T>(4); c.CloseComponent(); }));
+            b.CloseComponent();
+        });
+        await dialog.InvokeAsync(() => { _ = screen.OpenEdit(value, typeof(T).Name); });
+        dialog.WaitForElement("button[title^=Uložit]");
+        return dialog;
+    }
+
+    [Fact]
+    public async Task TheUsersOwnSettingsSaveAndShowAgainAfterTheReload()
+    {
+        var screen = await DataApiServer.Screen(this);
+        var me = (await screen.LoadDataAsync<CurrentUser>(ParamsHelper.CreateQueryParams())).Single();
+        var dialog = await Edit<EditCurrentUser>(screen, me);
+        await Type(dialog, "Telefon", "+420 777 123 456");
+        await dialog.InvokeAsync(() => dialog.Find("button[title^=Uložit]").Click());
+
+        var nav = Services.GetRequiredService<BunitNavigationManager>();
+        dialog.WaitForAssertion(() => Assert.True(nav.History.Single().Options.ForceLoad), TimeSpan.FromSeconds(5));
+        Assert.Equal("+420 777 123 456", (await screen.LoadDataAsync<CurrentUser>(ParamsHelper.CreateQueryParams())).Single().PhoneNumber);
+    }
+
+    [Theory]
+    [InlineData(SendByEnum.Zakladni, false, false)]
+    [InlineData(SendByEnum.SMTP_server, true, false)]
+    [InlineData(SendByEnum.Office_365, false, true)]
+    public async Task TheMailModeShowsTheServerFieldsOrTheMicrosoftSignIn(SendByEnum mode, bool server, bool microsoft)
+    {
+        var screen = await DataApiServer.Screen(this);
+        var dialog = await Edit<EditEmail>(screen, new CurrentUserEmail { Id = "1", SendByMenu = ((int)mode).ToString() });
+        Assert.Equal(server, dialog.FindAll("label").Any(l => l.TextContent == screen.Locate("SMTPServer")));
+        Assert.Equal(microsoft, dialog.FindAll("button").Any(b => b.TextContent.Contains(screen.Locate("Prihlasit"))));
+    }
+
+    [Fact]
+    public async Task TheMailServerSettingsSaveAndShowAgain()
+    {
+        var screen = await DataApiServer.Screen(this);
+        var mail = (await screen.LoadDataAsync<CurrentUserEmail>(ParamsHelper.CreateQueryParams())).Single();
+        mail.SendByMenu = ((int)SendByEnum.SMTP_server).ToString();
+        mail = await screen.SubmitChanges(mail);
+        var dialog = await Edit<EditEmail>(screen, mail);
+        await Type(dialog, screen.Locate("SMTPServer"), "smtp.example.test");
+        await dialog.InvokeAsync(() => dialog.Find("button[title^=Uložit]").Click());
+
+        dialog.WaitForAssertion(() => Assert.Empty(dialog.FindAll(".modal")), TimeSpan.FromSeconds(5));
+        Assert.Equal("smtp.example.test", (await screen.LoadDataAsync<CurrentUserEmail>(ParamsHelper.CreateQueryParams())).Single().SMTPServer);
+    }
+
+    [Fact]
+    public async Task SwitchingTheCompanyReloadsWithTheOtherCompany()
+    {
+        var screen = await DataApiServer.Screen(this);
+        var current = new ApiCompany { Id = screen.Token.CurrentUser.CompanyId.ToString(), CompanyName = screen.Token.CurrentUser.CompanyName };
+        var dialog = await Edit<EditApiCompany>(screen, current);
+        dialog.WaitForAssertion(() => Assert.Contains("Zkušební firma v.o.s.", dialog.Markup), TimeSpan.FromSeconds(5));
+        await dialog.InvokeAsync(() => dialog.FindAll("tr").First(r => r.TextContent.Contains("Zkušební firma")).Click());
+        await dialog.InvokeAsync(() => dialog.Find("button[title^=Uložit]").Click());
+
+        var nav = Services.GetRequiredService<BunitNavigationManager>();
+        dialog.WaitForAssertion(() => Assert.Equal(("http://localhost/", true), (nav.Uri, nav.History.Single().Options.ForceLoad)), TimeSpan.FromSeconds(5));
+        Assert.Equal("Zkušební firma v.o.s.", screen.Token.CurrentUser.CompanyName);
+        await screen.SubmitChanges(new ApiCompany { Id = current.Id, NewId = current.Id });
+    }
+
+    [Fact]
+    public async Task LogoutSignsOutAndEndsAtConnect()
+    {
+        var connect = Render<ConnectApi>(p => p.Add(c => c.ReturnPage, "adresy"));
+        Services.GetRequiredService<MyAuthenticationStateProvider>().Login(await SignIn.SignInInteractively(System.Threading.CancellationToken.None));
+        Render<Logout>();
+
+        var nav = Services.GetRequiredService<BunitNavigationManager>();
+        connect.WaitForAssertion(() => Assert.Equal("http://localhost/connect", nav.Uri));
+        Assert.Null(MyAuthenticationStateProvider.UserInfoFile.Read());
+    }
+
+    [Fact]
+    public async Task AnAnswerThatTheClientIsUnknownEndsTheSignIn()
+    {
+        var screen = await DataApiServer.Screen(this);
+        bool loggedOut = false;
+        screen.OnLogOut += (s, e) => loggedOut = true;
+        screen.OnShowMessageBox += (s, e) => screen.MessageBoxResult = MyMessagebox.MessageBoxResults.ok;
+        var app = DataSource.API.ClientApp;
+        DataSource.API.ClientApp = "";
+        try
+        {
+            await screen.LoadDataAsync<CurrentUser>(ParamsHelper.CreateQueryParams(), false, false);
+        }
+        finally
+        {
+            DataSource.API.ClientApp = app;
+        }
+        Assert.True(loggedOut);
     }
 }

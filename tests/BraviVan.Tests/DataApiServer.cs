@@ -86,9 +86,9 @@ public static class DataApiServer
             .AcquireTokenInteractive([]).ExecuteAsync(CancellationToken.None);
         token.AccessToken = signIn.AccessToken;
         token.ValidTo = signIn.ExpiresOn;
-        token.CurrentUser = null;
-        token.WorkerCache = null;
-        await ValidTokens.APIAuthorization();
+        // Replaced, not cleared first: screens of earlier tests may still read the shared token.
+        token.CurrentUser = await DataSource.LoginToAPI(token);
+        token.WorkerCache = new WorkerHubCache(token.CurrentUser.UserRequestCount);
         // Screens of other tests, made without the API, leave the one shared worker hub client
         // failed (CreateFails) or without a hub ticket; this screen gets a client of its own.
         var hub = typeof(WorkerHubClient);
