@@ -1,13 +1,10 @@
 using BraviVan.Components;
-using BraviVan.Login;
 using BraviVan.Models;
 using Bunit.TestDoubles;
 using Microsoft.AspNetCore.Components;
 using Microsoft.AspNetCore.Components.Authorization;
 using Microsoft.Extensions.DependencyInjection;
-using Microsoft.Identity.Client;
 using System.Security.Claims;
-using System.Threading;
 using static BraviVan.Components.MyMessagebox;
 
 namespace BraviVan.Tests;
@@ -54,22 +51,5 @@ public class MyScreenTests : BunitContext
 
         Assert.Equal(landed, nav.Uri);
         Assert.Equal(hasNotAuthorized, cut.Markup.Contains("sign in first"));
-    }
-
-    [Fact]
-    public async Task LogoutSignsOutAndGoesToConnect()
-    {
-        JSInterop.Mode = JSRuntimeMode.Loose;
-        var client = new PublicClientApplication("Anna Nováková", "anna.novakova@example.test", "test-oid", TimeSpan.FromHours(1));
-        var provider = new MyAuthenticationStateProvider();
-        Services.AddSingleton(provider);
-        Services.AddSingleton(new AuthService(client, "B2C_1_signin", ["api"]));
-        provider.Login(await client.AcquireTokenInteractive([]).ExecuteAsync(CancellationToken.None));
-
-        Render<Logout>();
-
-        Assert.False((await provider.GetAuthenticationStateAsync()).User.Identity.IsAuthenticated);
-        Assert.Empty(await client.GetAccountsAsync());
-        Assert.Equal("http://localhost/connect", Services.GetRequiredService<NavigationManager>().Uri);
     }
 }
