@@ -211,6 +211,7 @@ namespace BraviVan.Components
                             SelectedTab += 1;
                             OnParametersSet();
                         }
+                        StateHasChanged();
                     }
                 }
             }
