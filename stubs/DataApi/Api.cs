@@ -315,7 +315,7 @@ public static partial class Api
         var all = new JArray();
         foreach (var name in (names ?? "").Split('|', StringSplitOptions.RemoveEmptyEntries))
         {
-            var row = rows.FirstOrDefault(r => Str(r, "EntityName") == name) ?? (JObject)rows.First(r => Str(r, "EntityName") == "*").DeepClone();
+            var row = rows.FirstOrDefault(r => Str(r, "EntityName") == name) ?? ((JObject)rows.First(r => Str(r, "EntityName") == "*").DeepClone()).Also(r => r["Id"] = NextId());
             row["EntityName"] = name;
             all.Add(row);
         }
@@ -395,6 +395,10 @@ public static partial class Api
                 return PostBlob(body, c);
             case "apicompany":
                 return SwitchCompany(body, c);
+            // An action on the user (MyVersionHistoryScreen: the new version was seen), not a record to save.
+            case "currentuser" when (int?)body["Action"] == (int)CurrentUser.ActionEnum.ClientIsKnown:
+                c.User.ClientIsNew = false;
+                return body;
         }
         var saved = Save(path, body, c);
         if (path == "currentuser") ApplyUserSettings(saved, c);

@@ -469,7 +469,7 @@ public static partial class Api
                 Cil = (int?)settings?["Cil"], CilNazev = Str(settings ?? [], "CilNazev"), DruhEnumId = int.TryParse(p.GetString("EnumId"), out var d) ? d : null,
                 DatumString = Str(header, "Summary") ?? $"{DateTime.Now:M/yyyy}", MaPolozky = items.Count > 0, Stav = 0, StavOznaceni = StavName(0),
                 UzivatelNazev = u.UserName, DatumVytvoreni = DateTime.Now, EmailString = p.GetString("Email"), Testovaci = p.GetString("Testovaci") == "1",
-                PuvodniPodani = (int?)creator["PodaniKOprave"]?["Id"], DetailNazev = p.GetString("Poznamka"), RowVersion = NewRowVersion(),
+                PuvodniPodani = (int?)(creator["PodaniKOprave"] as JObject)?["Id"], DetailNazev = p.GetString("Poznamka"), RowVersion = NewRowVersion(),
                 uiVytvorit = true, uiOdeslat = true, uiDotazNaPodani = true, uiUlozitJako = true, uiUpravit = true, uiZmenaStavu = true,
             };
             f.XmlString = FilingXml(f, creator);

@@ -164,12 +164,11 @@ public class AccountTests : BunitContext
     [Fact]
     public async Task LogoutSignsOutAndEndsAtConnect()
     {
-        var connect = Render<ConnectApi>(p => p.Add(c => c.ReturnPage, "adresy"));
         Services.GetRequiredService<MyAuthenticationStateProvider>().Login(await SignIn.SignInInteractively(System.Threading.CancellationToken.None));
-        Render<Logout>();
+        var logout = Render<Logout>();
 
         var nav = Services.GetRequiredService<BunitNavigationManager>();
-        connect.WaitForAssertion(() => Assert.Equal("http://localhost/connect", nav.Uri));
+        logout.WaitForAssertion(() => Assert.Equal("http://localhost/connect", nav.Uri));
         Assert.Null(MyAuthenticationStateProvider.UserInfoFile.Read());
     }
 

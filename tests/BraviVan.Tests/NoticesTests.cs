@@ -27,6 +27,21 @@ public class NoticesTests : BunitContext
     }
 
     [Fact]
+    public async Task TheVersionHistoryListsTheReleasesMarksTheNewOneKnownAndOpensALink()
+    {
+        var screen = await DataApiServer.Screen(this);
+        screen.Token.CurrentUser.ClientIsNew = true;
+        var dialog = Render<MyVersionHistoryScreen>(p => p.AddCascadingValue("Screen", screen));
+        await dialog.InvokeAsync(() => { _ = screen.OpenNews(); });
+
+        dialog.WaitForAssertion(() => Assert.Contains("Export a import seznamů", dialog.Markup), TimeSpan.FromSeconds(5));
+        Assert.False(screen.Token.CurrentUser.ClientIsNew);
+        Assert.Contains("border-left-width:4px", dialog.Find("#ApiVerzeAplikace_2").GetAttribute("style"));
+        await dialog.InvokeAsync(() => dialog.Find("#ApiVerzeAplikace_2").Click());
+        dialog.WaitForAssertion(() => Assert.Equal("http://127.0.0.1:5090/", JSInterop.Invocations["bravivan.jsHelper.GoToUrl"].Single().Arguments[0]));
+    }
+
+    [Fact]
     public async Task ASavedRecordsChangeLogListsItsChanges()
     {
         var screen = await DataApiServer.Screen(this);

@@ -1,0 +1,57 @@
+using BraviVan.Components;
+using BraviVan.Models;
+using PridaTra;
+using static PridaTra.GlobalFunctions;
+
+namespace BraviVan.Tests;
+
+[Collection(DataApiCollection.Name)]
+public class PodaniTests : BunitContext
+{
+    static async Task<PodaniBlazor> Filing(MyScreenData screen, Func<PodaniBlazor, bool> ready)
+    {
+        for (int i = 0; i < 100; i++)
+        {
+            var found = (await screen.LoadDataAsync<PodaniBlazor>(new PodaniQuery(), false)).FirstOrDefault(ready);
+            if (found != null)
+                return found;
+            await Task.Delay(100);
+        }
+        throw new TimeoutException();
+    }
+
+    static async Task Until(Func<bool> done)
+    {
+        for (int i = 0; i < 100 && !done(); i++)
+            await Task.Delay(100);
+        Assert.True(done());
+    }
+
+    [Fact]
+    public async Task AFilingIsCreatedListedWithItsXmlMovedByEachActionAndDownloaded()
+    {
+        var screen = await DataApiServer.Screen(this);
+        var known = (await screen.LoadDataAsync<PodaniBlazor>(new PodaniQuery(), false)).Select(p => p.Id).ToList();
+        var dialogs = Render<PodaniDialog>(p => p.AddCascadingValue("Screen", screen));
+        var creator = new PodaniCreator(TypPodaniEnum.DPH) { Header = new PodaniCreatorItem { Summary = "11/2026", Value = "dan" } };
+        await dialogs.InvokeAsync(() => { _ = screen.OpenDialog("CreatePodaniDialog", [creator]); });
+        dialogs.WaitForElement("button[title=Vytvořit]");
+        await dialogs.InvokeAsync(() => dialogs.Find("button[title=Vytvořit]").Click());
+
+        var filing = await Filing(screen, p => !known.Contains(p.Id));
+        Assert.Equal(((int)TypPodaniEnum.DPH, "11/2026"), (filing.Typ, filing.DatumString));
+        Task<bool> opened = null;
+        await dialogs.InvokeAsync(() => { opened = screen.OpenSubmission(int.Parse(filing.Id)); });
+        // the XML is handed to the script after the last render
+        await Until(() => JSInterop.Invocations["xmldispl.init"].Any(i => ((string)i.Arguments[1]).Contains("11/2026")));
+
+        dialogs.WaitForElement("button[title=Vytvořit]");
+        await dialogs.InvokeAsync(() => dialogs.Find("button[title=Vytvořit]").Click());
+        Assert.Equal(1, (await Filing(screen, p => p.Id == filing.Id && p.Stav == 1)).Stav);
+
+        await dialogs.InvokeAsync(() => dialogs.Find("button[title=Další]").Click());
+        dialogs.WaitForAssertion(() => Assert.Contains(dialogs.FindAll(".dropdown-item"), i => i.TextContent == "Stáhnout XML"));
+        await dialogs.InvokeAsync(() => dialogs.FindAll(".dropdown-item").First(i => i.TextContent == "Stáhnout XML").Click());
+        await Until(() => JSInterop.Invocations["downloadFileFromStream"].Any(i => "Podani_" + filing.Id + ".xml" == (string)i.Arguments[0]));
+    }
+}
