@@ -38,6 +38,26 @@ public class FilesTests : BunitContext
     }
 
     [Fact]
+    public async Task AStoredImageIsReplacedByAnUploadedFile()
+    {
+        var screen = await DataApiServer.Screen(this);
+        var stored = await screen.SubmitChanges(new BlobFile { FileName = "logo.png", FileContent = [1, 2, 3], EntityId = 1, TypeOfBlob = BlobFile.BlobType.logoCompany });
+        var edit = Render<EditImage>(p => p.AddCascadingValue("Screen", screen));
+        Task closed = null;
+        await edit.InvokeAsync(() => { closed = screen.OpenEdit(stored, "EditImage"); });
+
+        edit.WaitForAssertion(() => edit.FindComponent<Microsoft.AspNetCore.Components.Forms.InputFile>());
+        edit.FindComponent<Microsoft.AspNetCore.Components.Forms.InputFile>().UploadFiles(InputFileContent.CreateFromBinary([9, 8, 7, 6], "logo2.png"));
+        edit.WaitForAssertion(() => Assert.Contains("logo2.png", edit.Markup));
+        await edit.InvokeAsync(() => edit.Find("button[title^=Uložit]").Click());
+        await closed.WaitAsync(TimeSpan.FromSeconds(10));
+
+        var back = (await screen.LoadDataAsync<BlobFile>(ParamsHelper.CreateOne(stored.Id))).Single();
+        Assert.Equal("logo2.png", back.FileName);
+        Assert.Equal([9, 8, 7, 6], back.FileContent);
+    }
+
+    [Fact]
     public async Task AnEMailWithAPickedContactTheTypedBodyAndTheAttachmentLandsInTheOutbox()
     {
         var screen = await DataApiServer.Screen(this);
