@@ -191,4 +191,57 @@ public class AccountTests : BunitContext
         }
         Assert.True(loggedOut);
     }
+
+    [Fact]
+    public async Task ACertificateFileIsStoredAndListedAndGetsASetting()
+    {
+        var screen = await DataApiServer.Screen(this);
+        var cut = Render(b =>
+        {
+            b.OpenComponent<CascadingValue<MyScreenData>>(0);
+            b.AddAttribute(1, "Name", "Screen");
+            b.AddAttribute(2, "Value", screen);
+            b.AddAttribute(3, "ChildContent", (RenderFragment)(c =>
+            {
+                c.OpenComponent<EditCertificates>(4);
+                c.CloseComponent();
+                c.OpenComponent<MyImportDialog>(5);
+                c.CloseComponent();
+                c.OpenComponent<CertificateSettingsList>(6);
+                c.CloseComponent();
+                c.OpenComponent<EditCertificateSetting>(7);
+                c.CloseComponent();
+            }));
+            b.CloseComponent();
+        });
+        await cut.InvokeAsync(() => { _ = screen.OpenDialog("EditCertificates", "Certifikáty", []); });
+        await Pick(cut, "button[title=" + screen.Locate("Add") + "]", "Certifikát pro podání");
+        cut.FindComponent<Microsoft.AspNetCore.Components.Forms.InputFile>().UploadFiles(InputFileContent.CreateFromBinary([48, 130, 1, 2], "podpis.p12"));
+        cut.WaitForAssertion(() => Assert.Contains("podpis.p12", cut.Markup), TimeSpan.FromSeconds(5));
+        await cut.InvokeAsync(() => cut.Find("button[title^=Uložit]:not([disabled])").Click());
+        cut.WaitForAssertion(() => Assert.Contains(cut.FindAll("td"), td => td.TextContent == "podpis.p12"), TimeSpan.FromSeconds(5));
+
+        await cut.InvokeAsync(() => cut.FindAll("tr").First(r => r.TextContent.Contains("podpis.p12")).Click());
+        await cut.InvokeAsync(() => cut.Find("button[title=" + screen.Locate("Nastaveni") + "]:not([disabled])").Click());
+        await Pick(cut, "button[title=" + screen.Locate("Add") + "]", "Podpis podání");
+        await cut.InvokeAsync(() => cut.Find("button[title^=Uložit]:not([disabled])").Click());
+        var settings = new MyQueryParams();
+        settings.AddValue("CertificateType", (int)BlobFile.BlobType.podaniCert);
+        bool stored = false;
+        for (int i = 0; i < 50 && !stored; i++, await Task.Delay(100))
+            stored = (await screen.LoadDataAsync<CertificateSetting>(settings, false)).Any(s => s.ParameterId == "Podani");
+        Assert.True(stored);
+    }
+
+    /// <summary>Clicks the button that opens an edit dialog, then picks the entry of its combobox.</summary>
+    static async Task Pick(IRenderedComponent<ContainerFragment> cut, string opener, string entry)
+    {
+        cut.WaitForElement(opener);
+        await cut.InvokeAsync(() => cut.FindAll(opener).Last().Click());
+        cut.WaitForElement("button[data-combobox]");
+        await cut.InvokeAsync(() => cut.Find("button[data-combobox]").FocusIn());
+        await cut.InvokeAsync(() => cut.Find("button[data-combobox]").Click());
+        cut.WaitForAssertion(() => Assert.Contains(cut.FindAll(".dropdown-menu.show .dropdown-item"), i => i.TextContent.Contains(entry)), TimeSpan.FromSeconds(5));
+        await cut.InvokeAsync(() => cut.FindAll(".dropdown-menu.show .dropdown-item").First(i => i.TextContent.Contains(entry)).Click());
+    }
 }
