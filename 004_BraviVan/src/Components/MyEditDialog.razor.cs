@@ -1046,7 +1046,7 @@ namespace BraviVan.Components
       try
       {
 
-        // Bulk mode copies each selected row into a new T with Id "New", applies the chosen
+        // Bulk mode copies each selected row into a new T with Id "new", applies the chosen
         // columns from Selected.Value, and submits them all at once.
         if (Status == DiagStatus.selected)
         {
@@ -1058,7 +1058,7 @@ namespace BraviVan.Components
             {
               prop.SetValue(it, prop.GetValue(item, null), null);
             }
-            it.Id = "New";
+            it.Id = "new";
             foreach (string col in Selected.ColumnsToChange)
             {
               object value = (Selected.Value).GetType().GetProperty(col).GetValue((Selected.Value));
