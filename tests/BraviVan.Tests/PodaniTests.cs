@@ -54,4 +54,40 @@ public class PodaniTests : BunitContext
         await dialogs.InvokeAsync(() => dialogs.FindAll(".dropdown-item").First(i => i.TextContent == "Stáhnout XML").Click());
         await Until(() => JSInterop.Invocations["downloadFileFromStream"].Any(i => "Podani_" + filing.Id + ".xml" == (string)i.Arguments[0]));
     }
+
+    [Theory]
+    [InlineData(TypPodaniEnum.DPH, true, true, true, false, "Obnovit|Oprava|Vytvořit|EPO|Dotázat|Odeslat|Další")]
+    [InlineData(TypPodaniEnum.ELDP, false, true, false, false, "Obnovit|Oprava|ePortál|Další")]
+    [InlineData(TypPodaniEnum.DPH, false, false, false, true, "Obnovit|Oprava|Tisk|Další")]
+    public async Task TheActionsOfAFilingFollowItsFlagsTargetAndPrintout(TypPodaniEnum typ, bool uiActions, bool uiSaveAs, bool uiSend, bool printout, string buttons)
+    {
+        var screen = await DataApiServer.Screen(this);
+        var filing = await screen.SubmitChanges(new PodaniBlazor
+        {
+            Typ = (int)typ, Cil = typ == TypPodaniEnum.DPH ? 1 : 2, DatumString = "12/2026", Stav = 0, XmlString = "<Podani/>",
+            uiVytvorit = uiActions, uiDotazNaPodani = uiActions, uiOdeslat = uiSend, uiUlozitJako = uiSaveAs, uiZmenaStavu = true,
+        });
+        if (printout)
+            await screen.SubmitChanges(new BlobFile { FileName = "podani.pdf", FileContent = [37, 80, 68, 70], EntityId = long.Parse(filing.Id), TypeOfBlob = BlobFile.BlobType.report });
+        var dialogs = Render<PodaniDialog>(p => p.AddCascadingValue("Screen", screen));
+        await dialogs.InvokeAsync(() => { _ = screen.OpenSubmission(int.Parse(filing.Id)); });
+
+        dialogs.WaitForAssertion(() => Assert.Equal(buttons, string.Join("|", dialogs.FindAll(".modal-footer button[title]").Select(b => b.GetAttribute("title")))), TimeSpan.FromSeconds(5));
+    }
+
+    [Theory]
+    [InlineData(null, 1)]
+    [InlineData(3, 3)]
+    public async Task ANewFilingTakesTheKindOfItsHeaderOrTheDefaultOfItsSettings(int? headerKind, int kind)
+    {
+        var screen = await DataApiServer.Screen(this);
+        var known = (await screen.LoadDataAsync<PodaniBlazor>(new PodaniQuery(), false)).Select(p => p.Id).ToList();
+        var dialogs = Render<PodaniDialog>(p => p.AddCascadingValue("Screen", screen));
+        var creator = new PodaniCreator(TypPodaniEnum.DPH) { Header = new PodaniCreatorItem { EnumId = headerKind, Summary = "10/2026" } };
+        await dialogs.InvokeAsync(() => { _ = screen.OpenDialog("CreatePodaniDialog", [creator]); });
+        dialogs.WaitForElement("button[title=Vytvořit]");
+        await dialogs.InvokeAsync(() => dialogs.Find("button[title=Vytvořit]").Click());
+
+        Assert.Equal(kind, (await Filing(screen, p => !known.Contains(p.Id))).DruhEnumId);
+    }
 }
