@@ -51,6 +51,26 @@ public class AccountTests : BunitContext
     }
 
     [Fact]
+    public async Task AUserTheApiDoesNotKnowIsToldAccessIsNotAllowed()
+    {
+        Services.AddSingleton(new AuthService(new PublicClientApplication("Cizí", "cizi@example.test", "test-oid", TimeSpan.FromHours(1)), "B2C_1_signin", ["api"]));
+        var screen = await DataApiServer.Screen(this);
+        screen.Token.AccessToken = null;
+        screen.Token.CurrentUser = null;
+        try
+        {
+            var connect = Render<ConnectApi>(p => p.Add(c => c.ReturnPage, "adresy"));
+            connect.WaitForAssertion(() => Assert.Contains("Access to application 'BraviVan' is not allowed", connect.Markup), TimeSpan.FromSeconds(15));
+            Assert.Empty(Services.GetRequiredService<BunitNavigationManager>().History);
+        }
+        finally
+        {
+            MyAuthenticationStateProvider.UserInfoFile.Delete();
+            await DataApiServer.Screen(this);
+        }
+    }
+
+    [Fact]
     public async Task ASecondSignInForTheSamePageIsARedirectLoop()
     {
         JSInterop.Mode = JSRuntimeMode.Loose;
