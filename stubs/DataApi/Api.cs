@@ -161,7 +161,7 @@ public static partial class Api
 
     /// <summary>
     /// 556 without a valid token or for an e-mail that has no user here; 554 without LocalId or
-    /// ClientApp; 558 when the UserId header names another user than the token's.
+    /// ClientApp; 558 when the UserId header names another user than the token's (not for apiuser).
     /// </summary>
     static Caller Authorize(HttpContext ctx)
     {
@@ -170,7 +170,8 @@ public static partial class Api
         string localId = ctx.Request.Headers["LocalId"], clientApp = ctx.Request.Headers["ClientApp"], userId = ctx.Request.Headers["UserId"];
         if (string.IsNullOrEmpty(localId) || string.IsNullOrEmpty(clientApp))
             throw new ApiError(554, "The client is not known (LocalId or ClientApp missing)");
-        if (!string.IsNullOrEmpty(userId) && userId != user.UserId.ToString())
+        // The user lookup (apiuser) answers the token's user, as the client refreshes it after a 558.
+        if (!string.IsNullOrEmpty(userId) && userId != user.UserId.ToString() && !"apiuser".Equals(((string)ctx.Request.RouteValues["path"] ?? "").Trim('/'), StringComparison.OrdinalIgnoreCase))
             throw new ApiError(558, "The signed-in user has changed");
         lock (Lock) user.B2CUser = t.Oid;
         return new Caller(t.Oid, t.Name, t.Email, user, localId);

@@ -264,4 +264,17 @@ public class AccountTests : BunitContext
         cut.WaitForAssertion(() => Assert.Contains(cut.FindAll(".dropdown-menu.show .dropdown-item"), i => i.TextContent.Contains(entry)), TimeSpan.FromSeconds(5));
         await cut.InvokeAsync(() => cut.FindAll(".dropdown-menu.show .dropdown-item").First(i => i.TextContent.Contains(entry)).Click());
     }
+
+    [Fact]
+    public async Task AnAnswerThatTheUserHasChangedReloadsWithTheSignedInUser()
+    {
+        var screen = await DataApiServer.Screen(this);
+        screen.OnShowMessageBox += (s, e) => screen.MessageBoxResult = MyMessagebox.MessageBoxResults.ok;
+        screen.Token.CurrentUser.UserId = 2;
+
+        await screen.LoadDataAsync<CurrentUser>(ParamsHelper.CreateQueryParams(), false, false);
+        Assert.Equal(1, screen.Token.CurrentUser.UserId);
+        var nav = Services.GetRequiredService<BunitNavigationManager>();
+        Assert.Equal(("http://localhost/", true), (nav.Uri, nav.History.Single().Options.ForceLoad));
+    }
 }
