@@ -818,7 +818,7 @@ namespace BraviVan.Components
                 SelectedId = DefaultSelectedId;
                 await SelectedIdChanged.InvokeAsync(SelectedId);
                 if (Parent != null && SelectedId != null)
-                    ComboSelected(this);
+                    Parent.ComboSelected(this);
             }
         }
 
