@@ -202,10 +202,11 @@ public static partial class Api
         if (!string.IsNullOrEmpty(bf.EmailString))
             return SendEmail(bf, c);
         var pars = string.IsNullOrEmpty(bf.ParamString) ? null : ParamsHelper.ReadQueryParams(bf.ParamString);
+        // ImportQuery names task 1013, the data import: it is done here at once.
+        if (bf.TypeOfBlob == BlobFile.BlobType.importData && pars != null && (pars.GetInt("WorkerTaskId") ?? 1013) == 1013)
+            return Import(bf, pars, c);
         if (pars?.GetInt("WorkerTaskId") is int task)
             return RunTask(task, pars, c, bf);
-        if (bf.TypeOfBlob == BlobFile.BlobType.importData && pars != null)
-            return Import(bf, pars, c);
         bf.Size = bf.FileContent?.Length ?? 0;
         bf.Created ??= DateTimeOffset.Now;
         bf.UserName ??= c.User.UserName;
