@@ -39,7 +39,7 @@ public class AccountTests : BunitContext
             var nav = Services.GetRequiredService<BunitNavigationManager>();
             var connect = Render<ConnectApi>(p => p.Add(c => c.ReturnPage, returnPage));
 
-            connect.WaitForAssertion(() => Assert.NotEmpty(nav.History), TimeSpan.FromSeconds(15));
+            await DataApiServer.Until(() => Assert.NotEmpty(nav.History));
             Assert.Equal(landed, nav.Uri);
             Assert.Equal("anna.novakova@example.test", screen.Token.CurrentUser.Login);
             Assert.Contains(JSInterop.Invocations["localStorageHandler.removeItem"], i => ConnectApi.ConnectionStateName.Equals(i.Arguments[0]));
@@ -131,10 +131,11 @@ public class AccountTests : BunitContext
         var me = (await screen.LoadDataAsync<CurrentUser>(ParamsHelper.CreateQueryParams())).Single();
         var dialog = await Edit<EditCurrentUser>(screen, me);
         await Type(dialog, "Telefon", "+420 777 123 456");
-        await dialog.InvokeAsync(() => dialog.Find("button[title^=Uložit]").Click());
+        dialog.WaitForElement("button[title^=Uložit]:not([disabled])", TimeSpan.FromSeconds(5));
+        await dialog.InvokeAsync(() => dialog.Find("button[title^=Uložit]:not([disabled])").Click());
 
         var nav = Services.GetRequiredService<BunitNavigationManager>();
-        dialog.WaitForAssertion(() => Assert.True(nav.History.Single().Options.ForceLoad), TimeSpan.FromSeconds(5));
+        await DataApiServer.Until(() => Assert.True(nav.History.Single().Options.ForceLoad));
         Assert.Equal("+420 777 123 456", (await screen.LoadDataAsync<CurrentUser>(ParamsHelper.CreateQueryParams())).Single().PhoneNumber);
     }
 
@@ -159,7 +160,8 @@ public class AccountTests : BunitContext
         mail = await screen.SubmitChanges(mail);
         var dialog = await Edit<EditEmail>(screen, mail);
         await Type(dialog, screen.Locate("SMTPServer"), "smtp.example.test");
-        await dialog.InvokeAsync(() => dialog.Find("button[title^=Uložit]").Click());
+        dialog.WaitForElement("button[title^=Uložit]:not([disabled])", TimeSpan.FromSeconds(5));
+        await dialog.InvokeAsync(() => dialog.Find("button[title^=Uložit]:not([disabled])").Click());
 
         dialog.WaitForAssertion(() => Assert.Empty(dialog.FindAll(".modal")), TimeSpan.FromSeconds(5));
         Assert.Equal("smtp.example.test", (await screen.LoadDataAsync<CurrentUserEmail>(ParamsHelper.CreateQueryParams())).Single().SMTPServer);
@@ -173,10 +175,11 @@ public class AccountTests : BunitContext
         var dialog = await Edit<EditApiCompany>(screen, current);
         dialog.WaitForAssertion(() => Assert.Contains("Zkušební firma v.o.s.", dialog.Markup), TimeSpan.FromSeconds(5));
         await dialog.InvokeAsync(() => dialog.FindAll("tr").First(r => r.TextContent.Contains("Zkušební firma")).Click());
-        await dialog.InvokeAsync(() => dialog.Find("button[title^=Uložit]").Click());
+        dialog.WaitForElement("button[title^=Uložit]:not([disabled])", TimeSpan.FromSeconds(5));
+        await dialog.InvokeAsync(() => dialog.Find("button[title^=Uložit]:not([disabled])").Click());
 
         var nav = Services.GetRequiredService<BunitNavigationManager>();
-        dialog.WaitForAssertion(() => Assert.Equal(("http://localhost/", true), (nav.Uri, nav.History.Single().Options.ForceLoad)), TimeSpan.FromSeconds(5));
+        await DataApiServer.Until(() => Assert.Equal(("http://localhost/", true), (nav.Uri, nav.History.Single().Options.ForceLoad)));
         Assert.Equal("Zkušební firma v.o.s.", screen.Token.CurrentUser.CompanyName);
         await screen.SubmitChanges(new ApiCompany { Id = current.Id, NewId = current.Id });
     }
@@ -188,7 +191,7 @@ public class AccountTests : BunitContext
         var logout = Render<Logout>();
 
         var nav = Services.GetRequiredService<BunitNavigationManager>();
-        logout.WaitForAssertion(() => Assert.Equal("http://localhost/connect", nav.Uri));
+        await DataApiServer.Until(() => Assert.Equal("http://localhost/connect", nav.Uri));
         Assert.Null(MyAuthenticationStateProvider.UserInfoFile.Read());
     }
 
@@ -238,12 +241,14 @@ public class AccountTests : BunitContext
         await Pick(cut, "button[title=" + screen.Locate("Add") + "]", "Certifikát pro podání");
         cut.FindComponent<Microsoft.AspNetCore.Components.Forms.InputFile>().UploadFiles(InputFileContent.CreateFromBinary([48, 130, 1, 2], "podpis.p12"));
         cut.WaitForAssertion(() => Assert.Contains("podpis.p12", cut.Markup), TimeSpan.FromSeconds(5));
+        cut.WaitForElement("button[title^=Uložit]:not([disabled])", TimeSpan.FromSeconds(5));
         await cut.InvokeAsync(() => cut.Find("button[title^=Uložit]:not([disabled])").Click());
         cut.WaitForAssertion(() => Assert.Contains(cut.FindAll("td"), td => td.TextContent == "podpis.p12"), TimeSpan.FromSeconds(5));
 
         await cut.InvokeAsync(() => cut.FindAll("tr").First(r => r.TextContent.Contains("podpis.p12")).Click());
         await cut.InvokeAsync(() => cut.Find("button[title=" + screen.Locate("Nastaveni") + "]:not([disabled])").Click());
         await Pick(cut, "button[title=" + screen.Locate("Add") + "]", "Podpis podání");
+        cut.WaitForElement("button[title^=Uložit]:not([disabled])", TimeSpan.FromSeconds(5));
         await cut.InvokeAsync(() => cut.Find("button[title^=Uložit]:not([disabled])").Click());
         var settings = new MyQueryParams();
         settings.AddValue("CertificateType", (int)BlobFile.BlobType.podaniCert);

@@ -70,6 +70,22 @@ public static class DataApiServer
         return root;
     }
 
+    /// <summary>Waits for a condition no render reports: a navigation, a script call, a record in the API.</summary>
+    public static async Task Until(Action check)
+    {
+        for (var end = DateTime.UtcNow.AddSeconds(15); ; await Task.Delay(50))
+        {
+            try
+            {
+                check();
+                return;
+            }
+            catch (Exception) when (DateTime.UtcNow < end)
+            {
+            }
+        }
+    }
+
     /// <summary>
     /// A screen as TestScreen makes it, made once its token is signed in and logged in to the API,
     /// as MyScreen does.
@@ -77,6 +93,8 @@ public static class DataApiServer
     public static async Task<MyScreenData> Screen(BunitContext ctx)
     {
         _ = Root.Value;
+        // Renders that answer the API or the hub may come late on a busy machine.
+        BunitContext.DefaultWaitTimeout = TimeSpan.FromSeconds(10);
         ctx.JSInterop.Mode = JSRuntimeMode.Loose;
         ctx.JSInterop.Setup<string>("bravivan.jsHelper.GetScriptVersion").SetResult("10");
         var state = new AuthenticationState(new ClaimsPrincipal(new ClaimsIdentity([new Claim("oid", "test-oid"), new Claim("emails", "tester@example.test")], "test")));

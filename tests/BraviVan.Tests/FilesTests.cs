@@ -30,7 +30,7 @@ public class FilesTests : BunitContext
         await grid.InvokeAsync(() => grid.Find("td div.flex-fill").Click());
         grid.WaitForElement("button[title=Stáhnout]");
         await grid.InvokeAsync(() => grid.Find("button[title=Stáhnout]").Click());
-        grid.WaitForAssertion(() => Assert.Equal(content, Downloaded(JSInterop)), TimeSpan.FromSeconds(5));
+        await DataApiServer.Until(() => Assert.Equal(content, Downloaded(JSInterop)));
 
         await grid.InvokeAsync(() => grid.Find("button[title=Odstranit]").Click());
         grid.WaitForAssertion(() => Assert.DoesNotContain("priloha.bin", grid.Markup), TimeSpan.FromSeconds(10));
@@ -49,7 +49,8 @@ public class FilesTests : BunitContext
         edit.WaitForAssertion(() => edit.FindComponent<Microsoft.AspNetCore.Components.Forms.InputFile>());
         edit.FindComponent<Microsoft.AspNetCore.Components.Forms.InputFile>().UploadFiles(InputFileContent.CreateFromBinary([9, 8, 7, 6], "logo2.png"));
         edit.WaitForAssertion(() => Assert.Contains("logo2.png", edit.Markup));
-        await edit.InvokeAsync(() => edit.Find("button[title^=Uložit]").Click());
+        edit.WaitForElement("button[title^=Uložit]:not([disabled])", TimeSpan.FromSeconds(5));
+        await edit.InvokeAsync(() => edit.Find("button[title^=Uložit]:not([disabled])").Click());
         await closed.WaitAsync(TimeSpan.FromSeconds(10));
 
         var back = (await screen.LoadDataAsync<BlobFile>(ParamsHelper.CreateOne(stored.Id))).Single();
@@ -71,7 +72,7 @@ public class FilesTests : BunitContext
         await dialog.InvokeAsync(() => dialog.Find("button[title=Přidat]").Click());
         dialog.WaitForAssertion(() => Assert.Contains("jan.dvorak@example.test", dialog.Markup), TimeSpan.FromSeconds(10));
         await dialog.InvokeAsync(() => dialog.FindAll("tr").First(r => r.TextContent.Contains("jan.dvorak")).QuerySelector("span.oi-plus").Click());
-        dialog.WaitForAssertion(() => Assert.Contains(JSInterop.Invocations["bravivan.jsHelper.SetInputValue"], i => "jan.dvorak@example.test".Equals(i.Arguments[1])));
+        await DataApiServer.Until(() => Assert.Contains(JSInterop.Invocations["bravivan.jsHelper.SetInputValue"], i => "jan.dvorak@example.test".Equals(i.Arguments[1])));
         var editor = dialog.FindComponent<MyTextEditor>();
         await editor.InvokeAsync(() => editor.Instance.PellEditorValueChanged("<p>Dobrý den, posílám fakturu.</p>"));
         await dialog.InvokeAsync(() => dialog.Find("button[title=Poslat]").Click());
@@ -99,10 +100,11 @@ public class FilesTests : BunitContext
 
         dialog.WaitForAssertion(() => Assert.Equal(inline, dialog.Find("iframe").GetAttribute("src")), TimeSpan.FromSeconds(10));
         await dialog.InvokeAsync(() => dialog.Find("button[title=Tisk]").Click());
+        await DataApiServer.Until(() => Assert.Single(JSInterop.Invocations["print"]));
         var print = (Append.Blazor.Printing.PrintOptions)JSInterop.Invocations["print"].Single().Arguments[0];
         Assert.Equal((Convert.ToBase64String(pdf), true), (print.Printable, print.Base64));
         await dialog.InvokeAsync(() => dialog.Find("button[title='Nové okno']").Click());
-        Assert.EndsWith("/pdf/" + stored.Id, (string)JSInterop.Invocations["bravivan.jsHelper.GoToUrl"].Single().Arguments[0]);
+        await DataApiServer.Until(() => Assert.EndsWith("/pdf/" + stored.Id, (string)JSInterop.Invocations["bravivan.jsHelper.GoToUrl"].Single().Arguments[0]));
 
     }
 }

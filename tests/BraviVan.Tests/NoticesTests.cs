@@ -38,7 +38,7 @@ public class NoticesTests : BunitContext
         Assert.False(screen.Token.CurrentUser.ClientIsNew);
         Assert.Contains("border-left-width:4px", dialog.Find("#ApiVerzeAplikace_2").GetAttribute("style"));
         await dialog.InvokeAsync(() => dialog.Find("#ApiVerzeAplikace_2").Click());
-        dialog.WaitForAssertion(() => Assert.Equal("http://127.0.0.1:5090/", JSInterop.Invocations["bravivan.jsHelper.GoToUrl"].Single().Arguments[0]));
+        await DataApiServer.Until(() => Assert.Equal("http://127.0.0.1:5090/", JSInterop.Invocations["bravivan.jsHelper.GoToUrl"].Single().Arguments[0]));
     }
 
     [Fact]
@@ -66,7 +66,7 @@ public class NoticesTests : BunitContext
 
         dialog.WaitForAssertion(() => Assert.Contains("prehled.csv", dialog.Markup), TimeSpan.FromSeconds(5));
         await dialog.InvokeAsync(() => dialog.FindAll("td div.flex-fill").First(d => d.TextContent == "prehled.csv").Click());
-        dialog.WaitForAssertion(() => Assert.Equal("prehled.csv", JSInterop.Invocations["downloadFileFromStream"].Single().Arguments[0]), TimeSpan.FromSeconds(5));
+        await DataApiServer.Until(() => Assert.Equal("prehled.csv", JSInterop.Invocations["downloadFileFromStream"].Single().Arguments[0]));
     }
 
     [Fact]
@@ -76,7 +76,7 @@ public class NoticesTests : BunitContext
         await DataApiServer.Screen(this);
         var page = Render<MyBIReport>(p => p.Add(r => r.Id, "1"));
 
-        page.WaitForAssertion(() => Assert.NotEmpty(JSInterop.Invocations["reportBI.embedPowerBIReport"]), TimeSpan.FromSeconds(5));
+        await DataApiServer.Until(() => Assert.NotEmpty(JSInterop.Invocations["reportBI.embedPowerBIReport"]));
         var embed = JSInterop.Invocations["reportBI.embedPowerBIReport"].Single().Arguments;
         Assert.Equal(("local-report-token", "http://127.0.0.1:5090/bi/report1"), (embed[0], embed[1]));
         Assert.NotNull(page.Find($"div[id='{embed[2]}']"));
