@@ -42,8 +42,9 @@ public class NoticesTests : BunitContext
     }
 
     [Fact]
-    public async Task ASavedRecordsChangeLogListsItsChanges()
+    public async Task ASavedRecordsChangeLogListsItsChangesInTheDialogAndOnTheLogPage()
     {
+        this.AddAuthorization().SetAuthorized("Anna").SetClaims(new("oid", "test-oid"), new("emails", "anna.novakova@example.test"));
         var screen = await DataApiServer.Screen(this);
         var address = await screen.SubmitChanges(new AdresaBlazor { Nazev = "Pekárna Klas", JmenoUlice = "Lidická", CisloOri = "12", Mesto = "Brno", Slozka = "1" });
         address.Mesto = "Jihlava";
@@ -54,6 +55,9 @@ public class NoticesTests : BunitContext
         dialog.WaitForAssertion(() => Assert.Equal(2, dialog.FindAll("tbody tr").Count(r => r.TextContent.Contains("Insert") || r.TextContent.Contains("Update"))), TimeSpan.FromSeconds(5));
         await dialog.InvokeAsync(() => dialog.FindAll("tbody tr").First(r => r.TextContent.Contains("Update")).Click());
         dialog.WaitForAssertion(() => Assert.Contains("Mesto: Brno → Jihlava", dialog.Markup));
+
+        var page = Render<MyLogComponent>();
+        page.WaitForAssertion(() => Assert.Contains("Mesto: Brno → Jihlava", page.Markup));
     }
 
     [Fact]
