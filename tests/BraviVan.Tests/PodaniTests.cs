@@ -1,6 +1,7 @@
 using BraviVan.Components;
 using BraviVan.Models;
 using PridaTra;
+using Microsoft.AspNetCore.Components;
 using static PridaTra.GlobalFunctions;
 
 namespace BraviVan.Tests;
@@ -28,11 +29,25 @@ public class PodaniTests : BunitContext
     }
 
     [Fact]
-    public async Task AFilingIsCreatedListedWithItsXmlMovedByEachActionAndDownloaded()
+    public async Task AFilingIsCreatedOpenedFromItsFinishedRequestMovedByAnActionAndItsXmlDownloaded()
     {
         var screen = await DataApiServer.Screen(this);
         var known = (await screen.LoadDataAsync<PodaniBlazor>(new PodaniQuery(), false)).Select(p => p.Id).ToList();
-        var dialogs = Render<PodaniDialog>(p => p.AddCascadingValue("Screen", screen));
+        // the header's request badge and the completed-request dialog, which holds the filing dialogs
+        var dialogs = Render(b =>
+        {
+            b.OpenComponent<CascadingValue<MyScreenData>>(0);
+            b.AddAttribute(1, "Name", "Screen");
+            b.AddAttribute(2, "Value", screen);
+            b.AddAttribute(3, "ChildContent", (RenderFragment)(c =>
+            {
+                c.OpenComponent<MyHubClientNotification>(4);
+                c.CloseComponent();
+                c.OpenComponent<MyRequestCompletedDialog>(5);
+                c.CloseComponent();
+            }));
+            b.CloseComponent();
+        });
         var creator = new PodaniCreator(TypPodaniEnum.DPH) { Header = new PodaniCreatorItem { Summary = "11/2026", Value = "dan" } };
         await dialogs.InvokeAsync(() => { _ = screen.OpenDialog("CreatePodaniDialog", [creator]); });
         dialogs.WaitForElement("button[title=Vytvořit]");
@@ -40,8 +55,8 @@ public class PodaniTests : BunitContext
 
         var filing = await Filing(screen, p => !known.Contains(p.Id));
         Assert.Equal(((int)TypPodaniEnum.DPH, "11/2026"), (filing.Typ, filing.DatumString));
-        Task<bool> opened = null;
-        await dialogs.InvokeAsync(() => { opened = screen.OpenSubmission(int.Parse(filing.Id)); });
+        dialogs.WaitForElement("button[title='Otevřít podání']");
+        await dialogs.InvokeAsync(() => dialogs.Find("button[title='Otevřít podání']").Click());
         // the XML is handed to the script after the last render
         await Until(() => JSInterop.Invocations["xmldispl.init"].Any(i => ((string)i.Arguments[1]).Contains("11/2026")));
 
