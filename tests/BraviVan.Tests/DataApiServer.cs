@@ -7,6 +7,7 @@ using System.Threading;
 using BraviVan.API;
 using BraviVan.Login;
 using BraviVan.Models;
+using PridaTra;
 using Microsoft.AspNetCore.Components;
 using Microsoft.AspNetCore.Components.Authorization;
 using Microsoft.Extensions.DependencyInjection;
@@ -71,19 +72,29 @@ public static class DataApiServer
     }
 
     /// <summary>Waits for a condition no render reports: a navigation, a script call, a record in the API.</summary>
-    public static async Task Until(Action check)
+    public static Task Until(Action check) => Until(() => { check(); return Task.CompletedTask; });
+
+    public static async Task Until(Func<Task> check)
     {
         for (var end = DateTime.UtcNow.AddSeconds(15); ; await Task.Delay(50))
         {
             try
             {
-                check();
+                await check();
                 return;
             }
             catch (Exception) when (DateTime.UtcNow < end)
             {
             }
         }
+    }
+
+    /// <summary>Waits until the user's background tasks, also those of earlier tests, have finished.</summary>
+    public static async Task Idle(MyScreenData screen)
+    {
+        var active = new WorkerRequestQuery();
+        active.AddValue("ActiveRequests", true);
+        await Until(async () => Assert.Empty(await screen.LoadDataAsync<ApiWorkerRequest>(active, false)));
     }
 
     /// <summary>

@@ -32,6 +32,7 @@ public class PodaniTests : BunitContext
     public async Task AFilingIsCreatedOpenedFromItsFinishedRequestMovedByAnActionAndItsXmlDownloaded()
     {
         var screen = await DataApiServer.Screen(this);
+        await DataApiServer.Idle(screen);
         var known = (await screen.LoadDataAsync<PodaniBlazor>(new PodaniQuery(), false)).Select(p => p.Id).ToList();
         // the header's request badge and the completed-request dialog, which holds the filing dialogs
         var dialogs = Render(b =>
@@ -55,7 +56,8 @@ public class PodaniTests : BunitContext
 
         var filing = await Filing(screen, p => !known.Contains(p.Id));
         Assert.Equal(((int)TypPodaniEnum.DPH, "11/2026"), (filing.Typ, filing.DatumString));
-        dialogs.WaitForElement("button[title='Otevřít podání']");
+        // the completion of this filing's request
+        dialogs.WaitForAssertion(() => Assert.Contains($"Podání {filing.Id} vytvořeno", dialogs.Find(".modal").TextContent));
         await dialogs.InvokeAsync(() => dialogs.Find("button[title='Otevřít podání']").Click());
         // the XML is handed to the script after the last render
         await Until(() => JSInterop.Invocations["xmldispl.init"].Any(i => ((string)i.Arguments[1]).Contains("11/2026")));

@@ -123,6 +123,7 @@ public class RequestsTests : BunitContext
     async Task<(MyScreenData, IRenderedComponent<ContainerFragment>)> Header()
     {
         var screen = await DataApiServer.Screen(this);
+        await DataApiServer.Idle(screen);
         return (screen, Render(b =>
         {
             b.OpenComponent<CascadingValue<MyScreenData>>(0);
