@@ -14,6 +14,10 @@ using Microsoft.Extensions.DependencyInjection;
 using System.Security.Claims;
 using Microsoft.Identity.Client;
 
+// The classes share static state of the client (the signed-in token, the worker hub client), so
+// they run one after another.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
 namespace BraviVan.Tests;
 
 /// <summary>

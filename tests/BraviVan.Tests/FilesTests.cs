@@ -86,8 +86,10 @@ public class FilesTests : BunitContext
     }
 
     [Fact]
-    public async Task AStoredPdfShowsInTheViewerPrintsAndOpensInANewTab()
+    public async Task AStoredPdfShowsInTheViewerPrintsAndOpensOnItsOwnPageInANewTab()
     {
+        this.AddAuthorization().SetAuthorized("Anna").SetClaims(new("oid", "test-oid"), new("emails", "anna.novakova@example.test"));
+        JSInterop.Setup<int>("bravivan.screen.attach", _ => true).SetResult(1200);
         var screen = await DataApiServer.Screen(this);
         JSInterop.Setup<bool>("bravivan.jsHelper.GetPdfSupport").SetResult(true);
         screen.BrowserWidth = 1200;
@@ -105,6 +107,9 @@ public class FilesTests : BunitContext
         Assert.Equal((Convert.ToBase64String(pdf), true), (print.Printable, print.Base64));
         await dialog.InvokeAsync(() => dialog.Find("button[title='Nové okno']").Click());
         await DataApiServer.Until(() => Assert.EndsWith("/pdf/" + stored.Id, (string)JSInterop.Invocations["bravivan.jsHelper.GoToUrl"].Single().Arguments[0]));
+
+        var page = Render<MyPdfPageComponent>(p => p.Add(c => c.Id, stored.Id));
+        page.WaitForAssertion(() => Assert.Equal(inline, page.Find("iframe").GetAttribute("src")));
 
     }
 }

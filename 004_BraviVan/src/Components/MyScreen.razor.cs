@@ -76,11 +76,16 @@ namespace BraviVan.Components
                 }
                 return;
             }
-            Screen = new MyScreenData(Nav, JSRuntime, state)
+            var screen = new MyScreenData(Nav, JSRuntime, state)
             {
                 PageUri = Nav.ToBaseRelativePath(Nav.Uri),
                 ScreenTitle = ScreenTitle
             };
+            // The width is known before Screen is set, so Content never renders with width 0
+            // (mobile): MyPdfViewer decides on inline display once, when it starts.
+            selfRef = DotNetObjectReference.Create(this);
+            screen.BrowserWidth = await JSRuntime.InvokeAsync<int>("bravivan.screen.attach", selfRef);
+            Screen = screen;
             Screen.OnShowMessageBox += Screen_OnShowMessageBox;
             Screen.OnShowProgressbar += Screen_OnShowProgressbar;
             Screen.OnHideProgressbar += Screen_OnHideProgressbar;
