@@ -71,6 +71,25 @@ public class AccountTests : BunitContext
     }
 
     [Fact]
+    public async Task ARequestWithoutATokenGoesToConnectWithItsPage()
+    {
+        var screen = await DataApiServer.Screen(this);
+        screen.PageUri = "adresy/5";
+        screen.Token.AccessToken = null;
+        try
+        {
+            await screen.LoadDataAsync<CurrentUser>(ParamsHelper.CreateQueryParams(), false, false);
+            var nav = Services.GetRequiredService<BunitNavigationManager>();
+            await DataApiServer.Until(() => Assert.StartsWith("http://localhost/connect/", nav.Uri));
+            Assert.Equal("adresy/5", System.Web.HttpUtility.UrlDecode(nav.Uri["http://localhost/connect/".Length..]));
+        }
+        finally
+        {
+            await DataApiServer.Screen(this);
+        }
+    }
+
+    [Fact]
     public async Task ASecondSignInForTheSamePageIsARedirectLoop()
     {
         JSInterop.Mode = JSRuntimeMode.Loose;
