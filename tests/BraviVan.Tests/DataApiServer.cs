@@ -102,6 +102,17 @@ public static class DataApiServer
     }
 
     /// <summary>
+    /// Waits for the screen's worker hub client and connects it, as a page with pending requests
+    /// has it; the stand-in's first report of a task may otherwise come before a slow connection.
+    /// </summary>
+    public static async Task HubConnected(MyScreenData screen)
+    {
+        await Until(() => Assert.NotNull(screen.ApiWorkerClient));
+        await screen.ApiWorkerClient.Connect();
+        await Until(() => Assert.True(screen.ApiWorkerClient.IsConnected));
+    }
+
+    /// <summary>
     /// A screen as TestScreen makes it, made once its token is signed in and logged in to the API,
     /// as MyScreen does.
     /// </summary>

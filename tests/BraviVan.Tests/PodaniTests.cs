@@ -33,6 +33,7 @@ public class PodaniTests : BunitContext
     {
         var screen = await DataApiServer.Screen(this);
         await DataApiServer.Idle(screen);
+        await DataApiServer.HubConnected(screen);
         var known = (await screen.LoadDataAsync<PodaniBlazor>(new PodaniQuery(), false)).Select(p => p.Id).ToList();
         // the header's request badge and the completed-request dialog, which holds the filing dialogs
         var dialogs = Render(b =>

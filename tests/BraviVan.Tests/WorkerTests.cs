@@ -124,6 +124,7 @@ public class RequestsTests : BunitContext
     {
         var screen = await DataApiServer.Screen(this);
         await DataApiServer.Idle(screen);
+        await DataApiServer.HubConnected(screen);
         return (screen, Render(b =>
         {
             b.OpenComponent<CascadingValue<MyScreenData>>(0);
