@@ -97,16 +97,6 @@ namespace BraviVan.Components
             await OnInit.InvokeAsync(Screen);
         }
 
-        protected override async Task OnAfterRenderAsync(bool firstRender)
-        {
-            if (Screen != null && selfRef == null)
-            {
-                selfRef = DotNetObjectReference.Create(this);
-                Screen.BrowserWidth = await JSRuntime.InvokeAsync<int>("bravivan.screen.attach", selfRef);
-                StateHasChanged();
-            }
-        }
-
         private void Screen_OnShowMessageBox(object sender, MessageboxEventArgs e)
         {
             Message = e;
