@@ -195,7 +195,8 @@ namespace BraviVan.Components
                 return;
             if (key.Key == "Escape" && Screen.ComboFilters.IsOpen)
                 Screen.ComboFilterClose();
-            Screen.KeyDown(key);
+            else
+                Screen.KeyDown(key);
         }
 
         [JSInvokable]
