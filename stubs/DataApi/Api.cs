@@ -292,6 +292,7 @@ public static partial class Api
     static bool Same(JToken t, string value)
     {
         if (t == null || t.Type == JTokenType.Null) return false;
+        if (t.Type == JTokenType.Boolean && value is "0" or "1") return (bool)t == (value == "1");
         var s = t.Type == JTokenType.Boolean ? ((bool)t).ToString() : t.ToString();
         if (decimal.TryParse(s, System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.InvariantCulture, out var a)
             && decimal.TryParse(value, System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.InvariantCulture, out var b))
