@@ -72,7 +72,7 @@ namespace BraviVan.Components
             if (!this.Hide)
             {
                 this.Hide = true;
-                IMyDialog diag = this.Screen.GetDialog(this.MyDialogId);
+                if (!this.Screen.TryGetDialog(this.MyDialogId, out IMyDialog diag)) return;
                 List<MyValidationMessage> resvm = this.Screen.ValidationMessages.Where((w) => w.EntityName == diag.EntityName).ToList();
                 List<string> strIgnore = new List<string>();
                 // Properties the user has already confirmed for this entity are left out of the
