@@ -130,14 +130,7 @@ public class AccountTests : BunitContext
 
     async Task<IRenderedComponent<ContainerFragment>> Edit<T>(MyScreenData screen, object value) where T : IComponent
     {
-        var dialog = Render(b =>
-        {
-            b.OpenComponent<CascadingValue<MyScreenData>>(0);
-            b.AddAttribute(1, "Name", "Screen");
-            b.AddAttribute(2, "Value", screen);
-            b.AddAttribute(3, "ChildContent", (RenderFragment)(c => { c.OpenComponent<T>(4); c.CloseComponent(); }));
-            b.CloseComponent();
-        });
+        var dialog = DataApiServer.InScreen(this, screen, typeof(T));
         await dialog.InvokeAsync(() => { _ = screen.OpenEdit(value, typeof(T).Name); });
         dialog.WaitForElement("button[title^=Uložit]");
         return dialog;
@@ -238,24 +231,7 @@ public class AccountTests : BunitContext
     public async Task ACertificateFileIsStoredAndListedAndGetsASetting()
     {
         var screen = await DataApiServer.Screen(this);
-        var cut = Render(b =>
-        {
-            b.OpenComponent<CascadingValue<MyScreenData>>(0);
-            b.AddAttribute(1, "Name", "Screen");
-            b.AddAttribute(2, "Value", screen);
-            b.AddAttribute(3, "ChildContent", (RenderFragment)(c =>
-            {
-                c.OpenComponent<EditCertificates>(4);
-                c.CloseComponent();
-                c.OpenComponent<MyImportDialog>(5);
-                c.CloseComponent();
-                c.OpenComponent<CertificateSettingsList>(6);
-                c.CloseComponent();
-                c.OpenComponent<EditCertificateSetting>(7);
-                c.CloseComponent();
-            }));
-            b.CloseComponent();
-        });
+        var cut = DataApiServer.InScreen(this, screen, typeof(EditCertificates), typeof(MyImportDialog), typeof(CertificateSettingsList), typeof(EditCertificateSetting));
         await cut.InvokeAsync(() => { _ = screen.OpenDialog("EditCertificates", "Certifikáty", []); });
         await Pick(cut, "button[title=" + screen.Locate("Add") + "]", "Certifikát pro podání");
         cut.FindComponent<Microsoft.AspNetCore.Components.Forms.InputFile>().UploadFiles(InputFileContent.CreateFromBinary([48, 130, 1, 2], "podpis.p12"));

@@ -113,6 +113,26 @@ public static class DataApiServer
     }
 
     /// <summary>
+    /// The components rendered side by side under the screen, cascaded as "Screen" as MyScreen does.
+    /// </summary>
+    public static IRenderedComponent<Bunit.Rendering.ContainerFragment> InScreen(BunitContext ctx, MyScreenData screen, params Type[] components) =>
+        ctx.Render(b =>
+        {
+            b.OpenComponent<CascadingValue<MyScreenData>>(0);
+            b.AddAttribute(1, "Name", "Screen");
+            b.AddAttribute(2, "Value", screen);
+            b.AddAttribute(3, "ChildContent", (RenderFragment)(c =>
+            {
+                foreach (var type in components)
+                {
+                    c.OpenComponent(4, type);
+                    c.CloseComponent();
+                }
+            }));
+            b.CloseComponent();
+        });
+
+    /// <summary>
     /// A screen as TestScreen makes it, made once its token is signed in and logged in to the API,
     /// as MyScreen does.
     /// </summary>

@@ -36,20 +36,7 @@ public class PodaniTests : BunitContext
         await DataApiServer.HubConnected(screen);
         var known = (await screen.LoadDataAsync<PodaniBlazor>(new PodaniQuery(), false)).Select(p => p.Id).ToList();
         // the header's request badge and the completed-request dialog, which holds the filing dialogs
-        var dialogs = Render(b =>
-        {
-            b.OpenComponent<CascadingValue<MyScreenData>>(0);
-            b.AddAttribute(1, "Name", "Screen");
-            b.AddAttribute(2, "Value", screen);
-            b.AddAttribute(3, "ChildContent", (RenderFragment)(c =>
-            {
-                c.OpenComponent<MyHubClientNotification>(4);
-                c.CloseComponent();
-                c.OpenComponent<MyRequestCompletedDialog>(5);
-                c.CloseComponent();
-            }));
-            b.CloseComponent();
-        });
+        var dialogs = DataApiServer.InScreen(this, screen, typeof(MyHubClientNotification), typeof(MyRequestCompletedDialog));
         var creator = new PodaniCreator(TypPodaniEnum.DPH) { Header = new PodaniCreatorItem { Summary = "11/2026", Value = "dan" } };
         await dialogs.InvokeAsync(() => { _ = screen.OpenDialog("CreatePodaniDialog", [creator]); });
         dialogs.WaitForElement("button[title=Vytvořit]");

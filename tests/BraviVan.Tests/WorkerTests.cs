@@ -125,21 +125,6 @@ public class RequestsTests : BunitContext
         var screen = await DataApiServer.Screen(this);
         await DataApiServer.Idle(screen);
         await DataApiServer.HubConnected(screen);
-        return (screen, Render(b =>
-        {
-            b.OpenComponent<CascadingValue<MyScreenData>>(0);
-            b.AddAttribute(1, "Name", "Screen");
-            b.AddAttribute(2, "Value", screen);
-            b.AddAttribute(3, "ChildContent", (RenderFragment)(c =>
-            {
-                c.OpenComponent<MyHubClientNotification>(4);
-                c.CloseComponent();
-                c.OpenComponent<MyRequestCompletedDialog>(5);
-                c.CloseComponent();
-                c.OpenComponent<MyUserNotifications>(6);
-                c.CloseComponent();
-            }));
-            b.CloseComponent();
-        }));
+        return (screen, DataApiServer.InScreen(this, screen, typeof(MyHubClientNotification), typeof(MyRequestCompletedDialog), typeof(MyUserNotifications)));
     }
 }
