@@ -112,6 +112,26 @@ public class FilesTests : BunitContext
         page.WaitForAssertion(() => Assert.Equal(inline, page.Find("iframe").GetAttribute("src")));
 
     }
+
+    [Fact]
+    public async Task ThePreviewFromAFileDetailStacksNoLowerThanTheDetail()
+    {
+        var screen = await DataApiServer.Screen(this);
+        JSInterop.Setup<bool>("bravivan.jsHelper.GetPdfSupport").SetResult(true);
+        screen.BrowserWidth = 1200;
+        await screen.SubmitChanges(new BlobFile { FileName = "nahled.pdf", FileContent = [37, 80, 68, 70], EntityId = 4712, TypeOfBlob = BlobFile.BlobType.documentAttachment });
+        var grid = Render<MyFileGrid>(p => p.AddCascadingValue("Screen", screen)
+            .Add(g => g.TypeOfBlob, BlobFile.BlobType.documentAttachment).Add(g => g.EntityId, 4712L));
+        var pdf = Render<MyPdfDialog>(p => p.AddCascadingValue("Screen", screen));
+        grid.WaitForAssertion(() => Assert.Contains("nahled.pdf", grid.Markup), TimeSpan.FromSeconds(10));
+        await grid.InvokeAsync(() => grid.Find("td div.flex-fill").Click());
+        grid.WaitForElement("button[title=Náhled]");
+        await grid.InvokeAsync(() => grid.Find("button[title=Náhled]").Click());
+        pdf.WaitForElement("iframe", TimeSpan.FromSeconds(10));
+        // the PDF box comes after the detail in the page, so an equal z-index puts it on top; without one the detail gets Bootstrap 5's 1055
+        int Z(AngleSharp.Dom.IElement modal) => int.Parse(System.Text.RegularExpressions.Regex.Match(modal.GetAttribute("style") ?? "", @"z-index:(\d+)").Groups[1].Value);
+        Assert.True(Z(pdf.Find(".modal")) >= Z(grid.Find(".modal")));
+    }
 }
 
 [Collection(DataApiCollection.Name)]
