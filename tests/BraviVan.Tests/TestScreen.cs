@@ -1,3 +1,4 @@
+using System.Reflection;
 using System.Security.Claims;
 using BraviVan.API;
 using BraviVan.Login;
@@ -24,6 +25,10 @@ public static class TestScreen
         var identity = new ClaimsIdentity([new Claim("oid", "test-oid"), new Claim("emails", "tester@example.test")], "test");
         var state = new AuthenticationState(new ClaimsPrincipal(identity));
         await ValidTokens.ObtainToken(state, ctx.JSInterop.JSRuntime);
+        // Without an API session the screen's worker hub start would go to connect with a page the
+        // screen gets only after its constructor, and show that error box beside the test's own;
+        // the screen starts no hub client, as after a failed start (DataApiServer.Screen resets it).
+        typeof(WorkerHubClient).GetField("CreateFails", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, true);
         return new MyScreenData(ctx.Services.GetRequiredService<NavigationManager>(), ctx.JSInterop.JSRuntime, state);
     }
 }
