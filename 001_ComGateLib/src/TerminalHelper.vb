@@ -107,12 +107,15 @@ Public Class TerminalHelper
 	End Sub
 
 	Private Async Function CheckExe(first As Boolean) As Task
+		' The info this call fetched: the background check may clear m_TerminalInfo meanwhile.
+		Dim info As Info = Nothing
 		Try
-			m_TerminalInfo = Await Data.GetDataAsyncExe(Of ComGateLib.Info)(Nothing)
+			info = Await Data.GetDataAsyncExe(Of ComGateLib.Info)(Nothing)
+			m_TerminalInfo = info
 			m_TerminalStatus = Await Data.PostDataAsyncExe(Of ComGateLib.TerminalResponse)(New ComGateLib.Terminal With {.CheckOnline = first, .SecureString = SecureString}, Nothing)
 		Catch ex As Exception
 			If first Then
-				If TerminalInfo Is Nothing Then
+				If info Is Nothing Then
 					Throw New Exception("Terminál neodpovídá, pravděpodobně je chybně zadána adresa terminálu: " & Environment.NewLine & ex.Message)
 				Else
 					Throw New Exception("Heslo k terminálu je pravděpodobně chybné: " & Environment.NewLine & ex.Message)

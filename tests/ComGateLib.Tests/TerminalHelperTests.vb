@@ -1,3 +1,5 @@
+Imports System.Net
+
 Public Class ConnectionTests
     <Fact>
     Public Async Function CheckConnectionReadsInfoAndOnlineStatus() As Task
@@ -14,13 +16,53 @@ Public Class ConnectionTests
     Public Async Function CheckConnectionTellsWrongAddressFromWrongSecureString(rightPort As Boolean, expected As String) As Task
         Dim unused = Terminal
         Dim t As New TerminalHelper("127.0.0.1", If(rightPort, Port, FreePort()), "wrong")
-        ' The constructor's own background check runs first; waiting for it keeps the two checks apart.
-        Dim firstCheck As New TaskCompletionSource()
-        AddHandler t.StatusChanged, Sub() firstCheck.TrySetResult()
-        Await firstCheck.Task.WaitAsync(TimeSpan.FromSeconds(10))
         Dim ex = Await Assert.ThrowsAsync(Of Exception)(Function() t.CheckConnection())
         Assert.StartsWith(expected, ex.Message)
         Assert.False(t.Connected)
+    End Function
+
+    ''' <summary>
+    ''' The constructor's background check is refused after this call has read the terminal's info and
+    ''' before this call's own refusal, so it has cleared TerminalInfo by then.
+    ''' </summary>
+    <Fact>
+    Public Async Function CheckConnectionBlamesTheSecureStringAlsoWhenTheBackgroundCheckFailsMeanwhile() As Task
+        Dim listener As New HttpListener()
+        Dim localPort = FreePort()
+        listener.Prefixes.Add($"http://127.0.0.1:{localPort}/")
+        listener.Start()
+        Dim callerAsked As New TaskCompletionSource()
+        Dim backgroundDone As New TaskCompletionSource()
+        Dim unused = Task.Run(
+            Async Function()
+                While listener.IsListening
+                    Dim ctx = Await listener.GetContextAsync()
+                    Dim reply = Task.Run(
+                        Async Function()
+                            Dim body = Await New IO.StreamReader(ctx.Request.InputStream).ReadToEndAsync()
+                            ctx.Response.StatusCode = 200
+                            If body.Contains("""checkOnline"":true") Then
+                                callerAsked.TrySetResult()
+                                Await backgroundDone.Task
+                                ctx.Response.StatusCode = 401
+                            ElseIf ctx.Request.HttpMethod = "POST" Then
+                                Await callerAsked.Task
+                                ctx.Response.StatusCode = 401
+                            End If
+                            Dim bytes = Text.Encoding.UTF8.GetBytes("{}")
+                            ctx.Response.OutputStream.Write(bytes, 0, bytes.Length)
+                            ctx.Response.Close()
+                        End Function)
+                End While
+            End Function)
+        Try
+            Dim t As New TerminalHelper("127.0.0.1", localPort, "wrong")
+            AddHandler t.StatusChanged, Sub() backgroundDone.TrySetResult()
+            Dim ex = Await Assert.ThrowsAsync(Of Exception)(Function() t.CheckConnection())
+            Assert.StartsWith("Heslo k terminálu je pravděpodobně chybné", ex.Message)
+        Finally
+            listener.Close()
+        End Try
     End Function
 
     <Theory>
