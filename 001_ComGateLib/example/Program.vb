@@ -9,7 +9,13 @@ Module Program
             Console.WriteLine("Usage: ComGateLibExample <ip> <port> <secureString>")
             Return
         End If
-        Run(args(0), CInt(args(1)), args(2)).GetAwaiter().GetResult()
+        Try
+            Run(args(0), CInt(args(1)), args(2)).GetAwaiter().GetResult()
+        Catch ex As Exception
+            ' The library tells a wrong address, secure string or amount by the exception's message.
+            Console.WriteLine(ex.Message)
+            Environment.ExitCode = 1
+        End Try
     End Sub
 
     Private Async Function Run(ip As String, port As Integer, secureString As String) As Task
