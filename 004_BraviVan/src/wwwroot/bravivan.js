@@ -22,7 +22,8 @@
 //   button owning a .dropdown-menu[aria-labelledby=id] (MyButton): ArrowUp/ArrowDown -> OnArrowUp/OnArrowDown,
 //     Escape -> CloseDropdown, Enter -> Confirmed while its menu is shown (else the browser's click does the same).
 //   Any other press -> ScreenKeyDown, except: while typing in a field only Escape, Shift+Enter and F1-F12 go on;
-//     Enter/Space on a button, link or checkbox stay the element's own; bare modifier keys never.
+//     Enter/Space on a button, link or checkbox and ArrowUp/ArrowDown on a checkbox stay the element's own;
+//     bare modifier keys never.
 //   Escape while a combo filter is open reaches MyScreen as ScreenKeyDown, which calls Screen.ComboFilterClose().
 (function () {
     'use strict';
@@ -412,6 +413,8 @@
         }
         if (isTyping(el) && !(e.key === 'Escape' || (e.key === 'Enter' && e.shiftKey) || /^F\d{1,2}$/.test(e.key))) return;
         if (el && el.matches('button, a[href], [role=button], input[type=checkbox], input[type=radio]') && (e.key === 'Enter' || e.key === ' ') && !e.shiftKey) return;
+        // MyCheckBox cycles its three states on ArrowUp/ArrowDown (on keyup); the page must not scroll or browse.
+        if (el && el.matches('input[type=checkbox]') && (e.key === 'ArrowUp' || e.key === 'ArrowDown')) { e.preventDefault(); return; }
         toScreen = true;
         // A shortcut may move focus into a field at once (e.g. "f" to the filter); the letter must not land there.
         if (printable(e) && e.key !== ' ' && !isTyping(el)) e.preventDefault();
