@@ -132,7 +132,10 @@
         },
         SetInputValue(id, value) {
             const el = byId(id);
-            if (el) el.value = value == null ? '' : value;
+            const v = value == null ? '' : String(value);
+            // A number field reads "12." or "-" as "" or "12": assigning the same value would drop the typed
+            // character and put the caret at the start.
+            if (el && el.value !== v) el.value = v;
         },
         SetCheckBoxValue(id, value) {
             const el = byId(id);
