@@ -111,9 +111,9 @@ namespace BraviVan.Components
             }
             if (key.ShiftKey && key.Key == "Enter")
             {
-                // Focus moves to the Add button before the callback, so the input being edited
-                // loses focus first and the browser raises its change event.
-                await Screen.Jsh.FocusElement(SaveButtonId);
+                // The input being edited loses focus before the callback, so the browser raises its
+                // change event. Focus goes to no button: the same Enter would click it and add again.
+                await Screen.Jsh.BlurElement();
                 await OnAddClick.InvokeAsync(Props);
             }
         }
