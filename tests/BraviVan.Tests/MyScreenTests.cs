@@ -5,6 +5,8 @@ using Microsoft.AspNetCore.Components;
 using Microsoft.AspNetCore.Components.Authorization;
 using Microsoft.Extensions.DependencyInjection;
 using System.Security.Claims;
+using Microsoft.AspNetCore.Components.Web;
+using WelreDex;
 using static BraviVan.Components.MyMessagebox;
 
 namespace BraviVan.Tests;
@@ -32,6 +34,35 @@ public class MyScreenTests : BunitContext
         cut.WaitForAssertion(() => Assert.Contains("Smazat adresu?", cut.Markup));
         cut.FindAll(".modal-footer button")[0].Click();
         Assert.Equal(MessageBoxResults.yes, await answer.WaitAsync(TimeSpan.FromSeconds(5)));
+    }
+
+    [Fact]
+    public async Task WhileAMessageBoxIsOpenEscapeDoesNotAskItsQuestionAgain()
+    {
+        await DataApiServer.Screen(this);
+        JSInterop.Setup<int>("bravivan.screen.attach", _ => true).SetResult(1280);
+        MyScreenData screen = null;
+        var cut = Render<MyScreen>(p => p
+            .AddCascadingValue(SignedIn())
+            .Add(s => s.OnInit, (MyScreenData s) => screen = s)
+            .Add(s => s.Content, s => b => { b.OpenComponent<TestAdresaEdit>(0); b.CloseComponent(); }));
+        cut.WaitForAssertion(() => Assert.NotNull(screen), TimeSpan.FromSeconds(5));
+        var item = await cut.InvokeAsync(() => screen.SubmitChanges(new AdresaBlazor { Nazev = "Escape", Mesto = "Brno", Slozka = "1" }));
+        await cut.InvokeAsync(() => { _ = screen.OpenEdit(item, nameof(TestAdresaEdit)); });
+        cut.WaitForElement("button[title^=Uložit]");
+        var id = cut.FindAll("label").First(l => l.TextContent == "Město").GetAttribute("for");
+        var city = cut.Find($"[id='{id}'] input, input[id='{id}']");
+        city.Input("Kolín");
+        city.FocusOut();
+
+        var escape = new KeyboardEventArgs { Key = "Escape" };
+        await cut.InvokeAsync(() => cut.Instance.ScreenKeyDown(escape));
+        cut.WaitForAssertion(() => Assert.Contains("Uložit změny?", cut.Markup));
+        await cut.InvokeAsync(() => cut.Instance.ScreenKeyDown(escape));
+        await Task.Delay(500);
+        Assert.Single(cut.Markup.Split("Uložit změny?").Skip(1));
+        cut.FindAll(".modal-footer button").Single(b => b.TextContent == "Ne").Click();
+        await cut.InvokeAsync(() => screen.DeleteEntity(item));
     }
 
     [Theory]

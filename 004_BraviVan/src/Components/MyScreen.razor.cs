@@ -191,7 +191,9 @@ namespace BraviVan.Components
         [JSInvokable]
         public void ScreenKeyDown(KeyboardEventArgs key)
         {
-            if (Screen == null)
+            // While a message box is open its keys are its own (MyMessagebox handles them): an
+            // Escape that closed the dialog behind it asked the same question again.
+            if (Screen == null || Screen.MessageBoxIsOpen)
                 return;
             if (key.Key == "Escape" && Screen.ComboFilters.IsOpen)
                 Screen.ComboFilterClose();
