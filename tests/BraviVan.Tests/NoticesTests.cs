@@ -27,6 +27,22 @@ public class NoticesTests : BunitContext
     }
 
     [Fact]
+    public async Task TheBellStaysAtAClickElsewhereUntilItsListIsOpenedAndClosed()
+    {
+        var screen = await DataApiServer.Screen(this);
+        screen.Token.CurrentUser.NotificationCount = 2;
+        var bell = Render<MyUserNotifications>(p => p.AddCascadingValue("Screen", screen));
+        var outside = bell.FindComponent<OutsideHandleContainer>().Instance;
+
+        await bell.InvokeAsync(() => outside.InvokeClickOutside());
+        Assert.Equal("2", bell.Find("span.oi-bell + span").TextContent);
+        await bell.InvokeAsync(() => bell.Find("span.oi-bell").ParentElement.Click());
+        bell.WaitForAssertion(() => Assert.DoesNotContain(screen.Locate("Nacitani"), bell.Find(".dropdown-menu.show").TextContent), TimeSpan.FromSeconds(5));
+        await bell.InvokeAsync(() => outside.InvokeClickOutside());
+        Assert.Empty(bell.FindAll("span.oi-bell"));
+    }
+
+    [Fact]
     public async Task TheVersionHistoryListsTheReleasesMarksTheNewOneKnownAndOpensALink()
     {
         var screen = await DataApiServer.Screen(this);

@@ -111,10 +111,10 @@ namespace BraviVan.Components
 				if (ShowDropdown)
 				{
 					ShowDropdown = false;
+					// Closing marks everything as seen by zeroing the count, which also hides the bell
+					// until new notices arrive.
+					Screen.Token.CurrentUser.NotificationCount = 0;
 				}
-				// Closing marks everything as seen by zeroing the count, which also hides the bell
-				// until new notices arrive.
-				Screen.Token.CurrentUser.NotificationCount = 0;
 				StateHasChanged();
 			}));
 			__builder.AddAttribute(2, "ChildContent", (RenderFragment)(content =>
