@@ -80,6 +80,22 @@ public class PodaniTests : BunitContext
         dialogs.WaitForAssertion(() => Assert.Equal(buttons, string.Join("|", dialogs.FindAll(".modal-footer button[title]").Select(b => b.GetAttribute("title")))), TimeSpan.FromSeconds(5));
     }
 
+    [Fact]
+    public async Task ACorrectionOpensAboveItsFiling()
+    {
+        var screen = await DataApiServer.Screen(this);
+        var filing = await screen.SubmitChanges(new PodaniBlazor { Typ = (int)TypPodaniEnum.DPH, Cil = 1, DatumString = "12/2026", Stav = 0, XmlString = "<Podani/>" });
+        var dialogs = Render<PodaniDialog>(p => p.AddCascadingValue("Screen", screen));
+        await dialogs.InvokeAsync(() => { _ = screen.OpenSubmission(int.Parse(filing.Id)); });
+        dialogs.WaitForElement("button[title=Oprava]");
+        await dialogs.InvokeAsync(() => dialogs.Find("button[title=Oprava]").Click());
+
+        // the filing's dialog holds the Oprava button, the correction's the other shown one
+        dialogs.WaitForAssertion(() => Assert.Equal(["z-index:1050;", "z-index:1051;"], dialogs.FindAll(".modal[style*='display:block']")
+            .OrderBy(m => m.QuerySelector("button[title=Oprava]") == null)
+            .Select(m => m.GetAttribute("style")[m.GetAttribute("style").IndexOf("z-index")..])), TimeSpan.FromSeconds(5));
+    }
+
     [Theory]
     [InlineData(null, 1)]
     [InlineData(3, 3)]

@@ -71,5 +71,9 @@ namespace BraviVan.Components
         /// Request from API completed
         /// </summary>
         void RequestCompleted(ApiWorkerRequest request);
+        /// <summary>
+        /// Render dialog
+        /// </summary>
+        void Render();
     }
 }

@@ -770,6 +770,8 @@ namespace BraviVan.Components
 
     public int Zindex { get; set; } = 1050;
 
+    public void Render() => StateHasChanged();
+
     private string SavebuttonId { get; set; } = Guid.NewGuid().ToString();
 
 

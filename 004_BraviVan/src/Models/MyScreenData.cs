@@ -1194,6 +1194,7 @@ namespace BraviVan.Models
             dialog ??= Dialogs.Where(e => e.ShowTimeTicks != null).OrderByDescending(e => e.ShowTimeTicks).FirstOrDefault();
             foreach (IMyDialog d in Dialogs)
             {
+                var was = (d.IsActive, d.Zindex);
                 bool shwsme = false;
                 if (dialog != null && d.Dialog != null)
                     if (dialog.Dialog?.MyDialogId == d.Dialog?.MyDialogId)
@@ -1210,6 +1211,10 @@ namespace BraviVan.Models
                     d.IsActive = false;
                     d.Zindex = 1050;
                 }
+                // The screen's render reaches no dialog drawn by a component without parameters (a
+                // named dialog, one held by another dialog): each changed dialog renders itself.
+                if (was != (d.IsActive, d.Zindex))
+                    d.Render();
             }
             // Consistency check: shows an error when the resulting active dialog differs from the
             // one requested.
