@@ -1,5 +1,7 @@
 // Data API stand-in: files, export, import, e-mail, ARES register, filings and background tasks
 // with their worker-hub reports.
+using System.Security.Cryptography;
+using System.Security.Cryptography.X509Certificates;
 using System.Text;
 using Microsoft.AspNetCore.SignalR;
 using Newtonsoft.Json;
@@ -207,11 +209,31 @@ public static partial class Api
             return Import(bf, pars, c);
         if (pars?.GetInt("WorkerTaskId") is int task)
             return RunTask(task, pars, c, bf);
+        if (bf.IsCertificate) Certificate(bf);
         bf.Size = bf.FileContent?.Length ?? 0;
         bf.Created ??= DateTimeOffset.Now;
         bf.UserName ??= c.User.UserName;
         bf.UserId ??= (short)c.User.UserId;
         return Save("blobfile", JObject.FromObject(bf, Json), c);
+    }
+
+    /// <summary>
+    /// A certificate file is opened with its password: 555 on CertificatePassword when it does not
+    /// open, otherwise its subject and expiry describe it and the password is not kept.
+    /// </summary>
+    static void Certificate(BlobFile bf)
+    {
+        try
+        {
+            using var cert = X509CertificateLoader.LoadPkcs12(bf.FileContent ?? [], bf.CertificatePassword);
+            bf.FileDescription = $"{cert.GetNameInfo(X509NameType.SimpleName, false)}, platný do {cert.NotAfter:d.M.yyyy}";
+        }
+        catch (CryptographicException)
+        {
+            var errors = new Dictionary<string, string[]> { ["CertificatePassword"] = ["Certifikát nelze tímto heslem otevřít"] };
+            throw new ApiError(555, "Validation failed", JsonConvert.SerializeObject(errors), nameof(BlobFile));
+        }
+        bf.CertificatePassword = null;
     }
 
     // ---------------------------------------------------------------- import

@@ -234,8 +234,13 @@ public class AccountTests : BunitContext
         var cut = DataApiServer.InScreen(this, screen, typeof(EditCertificates), typeof(MyImportDialog), typeof(CertificateSettingsList), typeof(EditCertificateSetting));
         await cut.InvokeAsync(() => { _ = screen.OpenDialog("EditCertificates", "Certifikáty", []); });
         await Pick(cut, "button[title=" + screen.Locate("Add") + "]", "Certifikát pro podání");
-        cut.FindComponent<Microsoft.AspNetCore.Components.Forms.InputFile>().UploadFiles(InputFileContent.CreateFromBinary([48, 130, 1, 2], "podpis.p12"));
+        using var key = System.Security.Cryptography.RSA.Create(2048);
+        using var cert = new System.Security.Cryptography.X509Certificates.CertificateRequest("CN=Podpis", key, System.Security.Cryptography.HashAlgorithmName.SHA256, System.Security.Cryptography.RSASignaturePadding.Pkcs1)
+            .CreateSelfSigned(DateTimeOffset.Now, DateTimeOffset.Now.AddYears(1));
+        cut.FindComponent<Microsoft.AspNetCore.Components.Forms.InputFile>().UploadFiles(InputFileContent.CreateFromBinary(cert.Export(System.Security.Cryptography.X509Certificates.X509ContentType.Pfx, "heslo"), "podpis.p12"));
         cut.WaitForAssertion(() => Assert.Contains("podpis.p12", cut.Markup), TimeSpan.FromSeconds(5));
+        await cut.InvokeAsync(() => cut.Find("input[type=password]").Input("heslo"));
+        await cut.InvokeAsync(() => cut.Find("input[type=password]").FocusOut());
         cut.WaitForElement("button[title^=Uložit]:not([disabled])", TimeSpan.FromSeconds(5));
         await cut.InvokeAsync(() => cut.Find("button[title^=Uložit]:not([disabled])").Click());
         cut.WaitForAssertion(() => Assert.Contains(cut.FindAll("td"), td => td.TextContent == "podpis.p12"), TimeSpan.FromSeconds(5));
