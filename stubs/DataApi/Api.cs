@@ -402,6 +402,9 @@ public static partial class Api
                 c.User.ClientIsNew = false;
                 return body;
         }
+        // A certificate setting is named from the list of settings its ParameterId comes from.
+        if (path == "certificatesetting")
+            body["ParameterName"] = Str(List("Enums.CertSetting").FirstOrDefault(r => Str(r, "Id") == Str(body, "ParameterId")) ?? [], "Summary");
         var saved = Save(path, body, c);
         if (path == "currentuser") ApplyUserSettings(saved, c);
         if (path == "currentuseremail") c.User.EmailMode = (GlobalFunctions.SendByEnum)(int.TryParse(Str(saved, "SendByMenu"), out var m) ? m : 1);
