@@ -186,7 +186,7 @@ public static partial class Api
         lock (Lock) return Tickets.TryGetValue(ticket, out var oid) && oid == t.Value.Oid;
     }
 
-    /// <summary>The "no-reply" Microsoft-account link page: marks the user's MSAccount as linked.</summary>
+    /// <summary>The "no-reply" Microsoft-account link page: links the user's MSAccount, or unlinks a linked one.</summary>
     public static IResult MsLogin(string watoken)
     {
         lock (Lock)
@@ -194,6 +194,11 @@ public static partial class Api
             if (watoken == null || !Tickets.Remove(watoken, out var oid))
                 return Results.Content("<html><body><h3>The link has expired.</h3></body></html>", "text/html", Encoding.UTF8, 400);
             var user = Users.FirstOrDefault(u => u.B2CUser == oid);
+            if (user.MSAccount != null)
+            {
+                user.MSAccount = null;
+                return Results.Content($"<html><body><h3>Mailbox {user.Login} is no longer linked.</h3>You can close this page.</body></html>", "text/html", Encoding.UTF8);
+            }
             user.MSAccount = user.Login;
             return Results.Content($"<html><body><h3>Mailbox {user.Login} is linked for sending e-mail.</h3>You can close this page.</body></html>", "text/html", Encoding.UTF8);
         }

@@ -65,6 +65,28 @@ public class MyScreenTests : BunitContext
         await cut.InvokeAsync(() => screen.DeleteEntity(item));
     }
 
+    [Fact]
+    public async Task AMicrosoftSignInTheScreenOpensIsCompletedOnceTheAccountHasChanged()
+    {
+        await DataApiServer.Screen(this);
+        MyScreenData screen = null;
+        Render<MyScreen>(p => p.AddCascadingValue(SignedIn()).Add(s => s.OnInit, (MyScreenData s) => screen = s));
+        await DataApiServer.Until(() => Assert.NotNull(screen));
+        int completed = 0;
+        screen.OnMSLoginCompleted += (s, e) => completed++;
+        using var http = new System.Net.Http.HttpClient();
+
+        foreach (var (request, opened, account) in new[] { ("link", 1, "anna.novakova@example.test"), ("unlink", 2, null) })
+        {
+            if (request == "link") screen.LoginToMSAccount = true; else screen.LogoutFromMSAccount = true;
+            await DataApiServer.Until(() => Assert.Equal(opened, JSInterop.Invocations["bravivan.jsHelper.GoToUrl"].Count));
+            // The page the tab opens links (or unlinks) the mailbox.
+            (await http.GetAsync((string)JSInterop.Invocations["bravivan.jsHelper.GoToUrl"].Last().Arguments[0])).EnsureSuccessStatusCode();
+            await DataApiServer.Until(() => Assert.Equal(opened, completed));
+            Assert.Equal((false, false, account), (screen.LoginToMSAccount, screen.LogoutFromMSAccount, screen.Token.CurrentUser.MSAccount));
+        }
+    }
+
     [Theory]
     [InlineData(true, "http://localhost/log")]
     [InlineData(false, "http://localhost/connect/log")]

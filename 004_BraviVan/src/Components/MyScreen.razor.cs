@@ -151,12 +151,15 @@ namespace BraviVan.Components
         /// <summary>
         /// EditEmail and CheckEmailLogin ask for the Microsoft-account sign-in (or sign-out) by
         /// setting a flag on the screen; the page the API names for it is opened in a new tab,
-        /// once per request.
+        /// once per request. While the request is open the user is reloaded every 2 s; once its
+        /// account has changed the flags are cleared, which raises OnMSLoginCompleted.
         /// </summary>
         private async void WatchMSLogin()
         {
             try
             {
+                string account = null;
+                int tick = 0;
                 while (!cts.IsCancellationRequested)
                 {
                     await Task.Delay(500, cts.Token);
@@ -164,9 +167,20 @@ namespace BraviVan.Components
                     if (asked && !MSLoginRunning)
                     {
                         MSLoginRunning = true;
+                        account = Screen.Token.CurrentUser?.MSAccount;
                         var uri = await Screen.ApiDataSource.GetMSLoginUri();
                         if (uri != null)
                             await Screen.Jsh.GoToUrl(uri);
+                    }
+                    else if (asked && ++tick % 4 == 0)
+                    {
+                        await Screen.ApiDataSource.RefreshCurrentUser();
+                        if (Screen.Token.CurrentUser?.MSAccount != account)
+                        {
+                            MSLoginRunning = false;
+                            Screen.LoginToMSAccount = false;
+                            Screen.LogoutFromMSAccount = false;
+                        }
                     }
                     else if (!asked)
                         MSLoginRunning = false;
