@@ -342,10 +342,13 @@ public static partial class Api
 
     /// <summary>
     /// SubmissionSettings: the settings of a filing type (Summary = JSON PodaniSettings), its kinds
-    /// (GetDruh), or the detail of a filing (GetCorrection).
+    /// (GetDruh), one kind by Id ("One", as a combo looks up its value), or the detail of a filing
+    /// (GetCorrection).
     /// </summary>
     static List<JObject> SubmissionSettings(ParamsHelper p)
     {
+        if (p.QueryName == "One")
+            return List("SubmissionKinds").Where(r => Str(r, "Id") == p.GetString("Id")).ToList();
         var typ = p.GetInt("TypPodani") ?? 0;
         var settings = List("SubmissionSettings").FirstOrDefault(r => Str(r, "Id") == typ.ToString()) ?? List("SubmissionSettings").First();
         if (p.GetBoolean("GetDruh") == true)
