@@ -289,6 +289,7 @@ public static partial class Api
         ("bireportblazor", "ReportId") => "Id",
         ("apiworkerrequest", "RequestId") => "Id",
         ("podaniblazor", "PodaniId") => "Id",
+        ("podaniblazor", "TypPodani") => "Typ",
         ("blobfile", "BlobType") => "TypeOfBlob",
         _ => key
     };
