@@ -89,6 +89,10 @@ public static partial class Api
         return jo;
     }
 
+    /// <summary>The type a file made for the user is kept under (MyReportsScreen lists these): one of filings, or any other.</summary>
+    static BlobFile.BlobType OutputType(string entity) =>
+        (entity ?? "").StartsWith("Podani", StringComparison.OrdinalIgnoreCase) ? BlobFile.BlobType.Podani : BlobFile.BlobType.BasicFile;
+
     static byte[] Csv(List<JObject> rows)
     {
         var cols = rows.SelectMany(r => r.Properties()).Where(x => x.Value is JValue && !NotExported.Contains(x.Name)).Select(x => x.Name).Distinct().ToList();
@@ -116,7 +120,7 @@ public static partial class Api
         var entity = p.GetString("BlazorEntityName");
         p.QueryName = p.QueryNamespace;
         var rows = ExportRows(entity, p, c);
-        var jo = Blob($"{entity}.xlsx", Xlsx(rows), c, BlobFile.BlobType.userExport, $"Exportováno řádků: {rows.Count}");
+        var jo = Blob($"{entity}.xlsx", Xlsx(rows), c, OutputType(entity), $"Exportováno řádků: {rows.Count}");
         jo["ExportedRowCount"] = rows.Count;
         return jo;
     }
@@ -142,7 +146,7 @@ public static partial class Api
             ParamsHelper.FileTypeEnum.xml => ("xml", Encoding.UTF8.GetBytes(new System.Xml.Linq.XElement("Rows", rows.Select(r => new System.Xml.Linq.XElement("Row", new System.Xml.Linq.XAttribute("Id", Str(r, "Id") ?? ""), Str(r, "Summary")))).ToString())),
             _ => ("csv", Csv(rows)),
         };
-        return Blob($"{entity}.{ext}", content, c, type == ParamsHelper.FileTypeEnum.pdf ? BlobFile.BlobType.report : BlobFile.BlobType.userExport, $"Vytvořeno: {title}");
+        return Blob($"{entity}.{ext}", content, c, OutputType(entity), $"Vytvořeno: {title}");
     }
 
     /// <summary>A one-page PDF with the given lines of text (Helvetica, no outside library).</summary>
