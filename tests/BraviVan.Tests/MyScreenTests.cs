@@ -1,9 +1,12 @@
+using BraviVan.API;
 using BraviVan.Components;
 using BraviVan.Models;
+using PridaTra;
 using Bunit.TestDoubles;
 using Microsoft.AspNetCore.Components;
 using Microsoft.AspNetCore.Components.Authorization;
 using Microsoft.Extensions.DependencyInjection;
+using System.Reflection;
 using System.Security.Claims;
 using Microsoft.AspNetCore.Components.Web;
 using WelreDex;
@@ -70,7 +73,10 @@ public class MyScreenTests : BunitContext
     {
         await DataApiServer.Screen(this);
         MyScreenData screen = null;
-        Render<MyScreen>(p => p.AddCascadingValue(SignedIn()).Add(s => s.OnInit, (MyScreenData s) => screen = s));
+        Render<MyScreen>(p => p
+            .AddCascadingValue(SignedIn())
+            .Add(s => s.OnInit, (MyScreenData s) => screen = s)
+            .Add(s => s.Content, s => b => b.AddMarkupContent(0, "<p>e-mail</p>")));
         await DataApiServer.Until(() => Assert.NotNull(screen));
         int completed = 0;
         screen.OnMSLoginCompleted += (s, e) => completed++;
@@ -84,6 +90,40 @@ public class MyScreenTests : BunitContext
             (await http.GetAsync((string)JSInterop.Invocations["bravivan.jsHelper.GoToUrl"].Last().Arguments[0])).EnsureSuccessStatusCode();
             await DataApiServer.Until(() => Assert.Equal(opened, completed));
             Assert.Equal((false, false, account), (screen.LoginToMSAccount, screen.LogoutFromMSAccount, screen.Token.CurrentUser.MSAccount));
+        }
+    }
+
+    [Fact]
+    public async Task AForcedLogoutReachesTheUserOnThePageHeMovedTo()
+    {
+        await DataApiServer.Screen(this);
+        var nav = Services.GetRequiredService<BunitNavigationManager>();
+        var user = ((List<ApiUser>)typeof(DataApi.Api).GetField("Users", BindingFlags.NonPublic | BindingFlags.Static).GetValue(null))
+            .Single(u => u.Login == "anna.novakova@example.test");
+        DataSource.API.CheckSeconds = "1";
+        try
+        {
+            MyScreenData list = null;
+            Render<MyScreen>(p => p
+                .AddCascadingValue(SignedIn())
+                .Add(s => s.OnInit, (MyScreenData s) => list = s)
+                .Add(s => s.Content, s => b => b.AddMarkupContent(0, "<p>list</p>")));
+            await DataApiServer.Until(() => Assert.NotNull(list));
+            await DisposeComponentsAsync();
+            nav.NavigateTo("log");
+            Render<MyScreen>(p => p
+                .AddCascadingValue(SignedIn())
+                .Add(s => s.Content, s => b => b.AddMarkupContent(0, "<p>log</p>")));
+            // The server's one-time answer that ends the sign-in, sent while the user is on log.
+            user.LogOut = 1;
+
+            await DataApiServer.Until(() => Assert.Equal("http://localhost/logout", nav.Uri));
+        }
+        finally
+        {
+            DataSource.API.CheckSeconds = null;
+            user.LogOut = 0;
+            await DisposeComponentsAsync();
         }
     }
 

@@ -237,7 +237,9 @@ namespace BraviVan.Components
                 Screen.OnHideProgressbar -= Screen_OnHideProgressbar;
                 Screen.OnScreenRender -= Screen_OnScreenRender;
                 Screen.OnNavbarContentChanged -= Screen_OnNavbarContentChanged;
-                Screen.OnLogOut -= Screen_OnLogOut;
+                // A left page posts no more heartbeats, and OnLogOut stays: an answer to the
+                // last one still signs the user out.
+                Screen.RunCheck = false;
             }
             if (selfRef != null)
             {

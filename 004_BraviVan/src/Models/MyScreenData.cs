@@ -504,8 +504,13 @@ namespace BraviVan.Models
             return result;
         }
         /// <summary>
+        /// The heartbeat goes on while this is set; MyScreen clears it when its page is left.
+        /// </summary>
+        public bool RunCheck { get; set; } = true;
+        /// <summary>
         /// Session heartbeat loop. It starts only when CheckSeconds parses as an integer, waits 5
-        /// seconds first, and then posts every CheckSeconds seconds until logout.
+        /// seconds first, and then posts every CheckSeconds seconds until logout or until RunCheck
+        /// is cleared.
         /// </summary>
         public async void CheckAPIAccess()
         {
@@ -513,7 +518,6 @@ namespace BraviVan.Models
             if (int.TryParse(DataSource.API.CheckSeconds, out chcksec))
             {
                 await Task.Delay(5000);
-                bool RunCheck = true;
                 while (RunCheck)
                 {
                     try
