@@ -19,9 +19,11 @@ public class AccountTests : BunitContext
 {
     readonly AuthService SignIn = new(new PublicClientApplication("Anna Nováková", "anna.novakova@example.test", "test-oid", TimeSpan.FromHours(1)), "B2C_1_signin", ["api"]);
 
+    readonly BunitAuthorizationContext Auth;
+
     public AccountTests()
     {
-        this.AddAuthorization();
+        Auth = this.AddAuthorization();
         Services.AddSingleton(new MyAuthenticationStateProvider());
         Services.AddSingleton(SignIn);
     }
@@ -85,6 +87,37 @@ public class AccountTests : BunitContext
         }
         finally
         {
+            await DataApiServer.Screen(this);
+        }
+    }
+
+    [Fact]
+    public async Task AnExpiredSignInGoesToConnectOnlyWithThePageTheUserIsOn()
+    {
+        var screen = await DataApiServer.Screen(this);
+        Auth.SetAuthorized("Anna Nováková");
+        Auth.SetClaims(new Claim("oid", "test-oid"), new Claim("emails", "tester@example.test"));
+        var nav = Services.GetRequiredService<BunitNavigationManager>();
+        DataSource.API.CheckSeconds = "1";
+        try
+        {
+            nav.NavigateTo("connect/log");
+            var connect = Render<ConnectApi>(p => p.Add(c => c.ReturnPage, "log"));
+            await DataApiServer.Until(() => Assert.Equal("http://localhost/log", nav.Uri));
+            // The connect page shows only its own layout: it has no screen of its own.
+            Assert.Empty(connect.FindAll("a[href=logout]"));
+            await DisposeComponentsAsync();
+            Render<MyScreen>(p => p.Add(s => s.Content, s => b => b.AddMarkupContent(0, "<p>log</p>")));
+            MyAuthenticationStateProvider.UserInfoFile.Delete();
+            screen.Token.ValidTo = DateTimeOffset.Now;
+
+            await DataApiServer.Until(() => Assert.StartsWith("http://localhost/connect/", nav.Uri));
+            Assert.All(nav.History.Select(h => h.Uri).Where(u => u.StartsWith("connect/")), u => Assert.Equal("log", System.Web.HttpUtility.UrlDecode(u["connect/".Length..])));
+        }
+        finally
+        {
+            DataSource.API.CheckSeconds = null;
+            await DisposeComponentsAsync();
             await DataApiServer.Screen(this);
         }
     }

@@ -76,6 +76,13 @@ namespace BraviVan.Components
                 }
                 return;
             }
+            // A signed-in page without Content (connect) shows only NotAuthorized and gets no
+            // screen: its requests would go to connect with the connect page as the return page.
+            if (Content == null)
+            {
+                Checked = true;
+                return;
+            }
             var screen = new MyScreenData(Nav, JSRuntime, state)
             {
                 PageUri = Nav.ToBaseRelativePath(Nav.Uri),
