@@ -2253,10 +2253,10 @@ namespace BraviVan.Models
                 {
                     var blb = new BlobFile() { TypeOfBlob = BlobFile.BlobType.importData, EntityId = Token.CurrentUser.UserId };
                     if (OpenLastFile)
-                        if (LastImportedFile != null)
+                        if (LastImportedFile?.TypeOfBlob == blb.TypeOfBlob)
                         {
-                            // The last file is pre-filled. FileContent is copied separately after
-                            // SyncEntity.
+                            // The last imported file is pre-filled (not an attachment added through
+                            // the same dialog). FileContent is copied separately after SyncEntity.
                             GlobalFunctions.SyncEntity(LastImportedFile, blb);
                             blb.FileContent = LastImportedFile.FileContent;
                         }
