@@ -374,6 +374,10 @@ public static partial class Api
                 return Page(SubmissionSettings(p), p);
             case "Enums":
                 return Page(Query("enums", List("Enums." + p.ActionName), p, c), p);
+            // The release notes of the version asked for, from the version history.
+            case "Reminder" when p.QueryName == "Versions":
+                return Page(Table("apiverzeaplikace").Where(r => Str(r, "Version") == p.GetString("Version")).Select(r => Row(Str(r, "Id"),
+                    $"<h4>Co je nového ve verzi {Str(r, "Version")}</h4><h5>{System.Net.WebUtility.HtmlEncode(Str(r, "Title"))}</h5>{Str(r, "Description")}")), p);
             case "Reminder":
                 return Page(Query("reminder", List("Reminder." + p.QueryName), p, c).Where(r => p.GetString("Version") == null || Str(r, "Inf") == null || Str(r, "Inf") == p.GetString("Version")), p);
             case "BlobTypes" when p.GetString("AddedTypesString") is string added:
