@@ -379,7 +379,7 @@ public static partial class Api
                 return Page(Table("apiverzeaplikace").Where(r => Str(r, "Version") == p.GetString("Version")).Select(r => Row(Str(r, "Id"),
                     $"<h4>Co je nového ve verzi {Str(r, "Version")}</h4><h5>{System.Net.WebUtility.HtmlEncode(Str(r, "Title"))}</h5>{Str(r, "Description")}")), p);
             case "Reminder":
-                return Page(Query("reminder", List("Reminder." + p.QueryName), p, c).Where(r => p.GetString("Version") == null || Str(r, "Inf") == null || Str(r, "Inf") == p.GetString("Version")), p);
+                return Page(Query("reminder", List("Reminder." + p.QueryName), p, c), p);
             case "BlobTypes" when p.GetString("AddedTypesString") is string added:
                 return Page(Query("blobtypes", List("BlobTypes").Where(r => added.Split('|').Contains(Str(r, "Id"))), p, c), p);
             case null:
