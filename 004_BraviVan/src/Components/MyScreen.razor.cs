@@ -196,6 +196,11 @@ namespace BraviVan.Components
             catch (TaskCanceledException)
             {
             }
+            catch (Exception ex)
+            {
+                // An error of the user's reload ends the watch in a message, not in the async void.
+                Screen.ShowError(ex);
+            }
         }
 
         [JSInvokable]
