@@ -497,6 +497,7 @@ public static partial class Api
             {
                 Id = id, Typ = typ, TypOznaceni = ((GlobalFunctions.TypPodaniEnum)typ).ToString(), TypNazev = Str(settings ?? [], "Nazev"),
                 Cil = (int?)settings?["Cil"], CilNazev = Str(settings ?? [], "CilNazev"), DruhEnumId = int.TryParse(p.GetString("EnumId"), out var d) ? d : null,
+                DruhNazev = Str(List("SubmissionKinds").FirstOrDefault(r => Str(r, "Id") == p.GetString("EnumId")) ?? [], "Summary"),
                 DatumString = Str(header, "Summary") ?? $"{DateTime.Now:M/yyyy}", MaPolozky = items.Count > 0, Stav = 0, StavOznaceni = StavName(0),
                 UzivatelNazev = u.UserName, DatumVytvoreni = DateTime.Now, EmailString = p.GetString("Email"), Testovaci = p.GetString("Testovaci") == "1",
                 PuvodniPodani = (int?)(creator["PodaniKOprave"] as JObject)?["Id"], DetailNazev = p.GetString("Poznamka"), RowVersion = NewRowVersion(),
