@@ -81,13 +81,16 @@ public static partial class Api
         var bf = new BlobFile
         {
             Id = NextId(), FileName = name, FileContent = content, Size = content.Length, Created = DateTimeOffset.Now,
-            UserName = c.User.UserName, UserId = (short)c.User.UserId, TypeOfBlob = type, EntityId = c.User.UserId, RowVersion = NewRowVersion(),
+            UserName = c.User.UserName, UserId = (short)c.User.UserId, TypeOfBlob = type, TypeOfBlobName = TypeName(type), EntityId = c.User.UserId, RowVersion = NewRowVersion(),
         };
         bf.AddTaskResult(1, result);
         var jo = JObject.FromObject(bf, Json);
         Table("blobfile").Add(jo);
         return jo;
     }
+
+    /// <summary>The name of a blob type, from the list of blob types (null for a type not listed).</summary>
+    static string TypeName(BlobFile.BlobType type) => Str(List("BlobTypes").FirstOrDefault(r => Str(r, "Id") == ((int)type).ToString()) ?? [], "Summary");
 
     /// <summary>The type a file made for the user is kept under (MyReportsScreen lists these): one of filings, or any other.</summary>
     static BlobFile.BlobType OutputType(string entity) =>
@@ -218,6 +221,7 @@ public static partial class Api
         bf.Created ??= DateTimeOffset.Now;
         bf.UserName ??= c.User.UserName;
         bf.UserId ??= (short)c.User.UserId;
+        bf.TypeOfBlobName = TypeName(bf.TypeOfBlob) ?? bf.TypeOfBlobName;
         return Save("blobfile", JObject.FromObject(bf, Json), c);
     }
 
