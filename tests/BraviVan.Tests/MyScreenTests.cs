@@ -20,16 +20,24 @@ public class MyScreenTests : BunitContext
     static Task<AuthenticationState> SignedIn() => Task.FromResult(new AuthenticationState(new ClaimsPrincipal(
         new ClaimsIdentity([new Claim("oid", "test-oid"), new Claim("emails", "tester@example.test")], "test"))));
 
+    /// <summary>A signed-in page showing the content, once its screen is built.</summary>
+    async Task<(IRenderedComponent<MyScreen> cut, MyScreenData screen)> Shown(RenderFragment content)
+    {
+        MyScreenData screen = null;
+        var cut = Render<MyScreen>(p => p
+            .AddCascadingValue(SignedIn())
+            .Add(s => s.OnInit, (MyScreenData s) => screen = s)
+            .Add(s => s.Content, s => content));
+        await DataApiServer.Until(() => Assert.NotNull(screen));
+        return (cut, screen);
+    }
+
     [Fact]
     public async Task ASignedInPageGetsItsScreenWithTheBrowserWidthAndAnswersTheMessageBox()
     {
         await DataApiServer.Screen(this);
         JSInterop.Setup<int>("bravivan.screen.attach", _ => true).SetResult(1280);
-        MyScreenData screen = null;
-        var cut = Render<MyScreen>(p => p
-            .AddCascadingValue(SignedIn())
-            .Add(s => s.OnInit, (MyScreenData s) => screen = s)
-            .Add(s => s.Content, s => b => b.AddMarkupContent(0, "<p id=\"content\">list</p>")));
+        var (cut, screen) = await Shown(b => b.AddMarkupContent(0, "<p id=\"content\">list</p>"));
 
         cut.WaitForAssertion(() => Assert.Equal(1280, screen?.BrowserWidth), TimeSpan.FromSeconds(5));
         Assert.NotNull(cut.Find("#content"));
@@ -44,12 +52,7 @@ public class MyScreenTests : BunitContext
     {
         await DataApiServer.Screen(this);
         JSInterop.Setup<int>("bravivan.screen.attach", _ => true).SetResult(1280);
-        MyScreenData screen = null;
-        var cut = Render<MyScreen>(p => p
-            .AddCascadingValue(SignedIn())
-            .Add(s => s.OnInit, (MyScreenData s) => screen = s)
-            .Add(s => s.Content, s => b => { b.OpenComponent<TestAdresaEdit>(0); b.CloseComponent(); }));
-        cut.WaitForAssertion(() => Assert.NotNull(screen), TimeSpan.FromSeconds(5));
+        var (cut, screen) = await Shown(b => { b.OpenComponent<TestAdresaEdit>(0); b.CloseComponent(); });
         var item = await cut.InvokeAsync(() => screen.SubmitChanges(new AdresaBlazor { Nazev = "Escape", Mesto = "Brno", Slozka = "1" }));
         await cut.InvokeAsync(() => { _ = screen.OpenEdit(item, nameof(TestAdresaEdit)); });
         cut.WaitForElement("button[title^=Uložit]");
@@ -72,12 +75,7 @@ public class MyScreenTests : BunitContext
     public async Task AMicrosoftSignInTheScreenOpensIsCompletedOnceTheAccountHasChanged()
     {
         await DataApiServer.Screen(this);
-        MyScreenData screen = null;
-        Render<MyScreen>(p => p
-            .AddCascadingValue(SignedIn())
-            .Add(s => s.OnInit, (MyScreenData s) => screen = s)
-            .Add(s => s.Content, s => b => b.AddMarkupContent(0, "<p>e-mail</p>")));
-        await DataApiServer.Until(() => Assert.NotNull(screen));
+        var (_, screen) = await Shown(b => b.AddMarkupContent(0, "<p>e-mail</p>"));
         int completed = 0;
         screen.OnMSLoginCompleted += (s, e) => completed++;
         using var http = new System.Net.Http.HttpClient();
@@ -103,17 +101,10 @@ public class MyScreenTests : BunitContext
         DataSource.API.CheckSeconds = "1";
         try
         {
-            MyScreenData list = null;
-            Render<MyScreen>(p => p
-                .AddCascadingValue(SignedIn())
-                .Add(s => s.OnInit, (MyScreenData s) => list = s)
-                .Add(s => s.Content, s => b => b.AddMarkupContent(0, "<p>list</p>")));
-            await DataApiServer.Until(() => Assert.NotNull(list));
+            await Shown(b => b.AddMarkupContent(0, "<p>list</p>"));
             await DisposeComponentsAsync();
             nav.NavigateTo("log");
-            Render<MyScreen>(p => p
-                .AddCascadingValue(SignedIn())
-                .Add(s => s.Content, s => b => b.AddMarkupContent(0, "<p>log</p>")));
+            await Shown(b => b.AddMarkupContent(0, "<p>log</p>"));
             // The server's one-time answer that ends the sign-in, sent while the user is on log.
             user.LogOut = 1;
 
