@@ -392,6 +392,9 @@ public static partial class Api
     static List<JObject> List(string name) =>
         Lists.FirstOrDefault(l => string.Equals(l.Key, name, StringComparison.OrdinalIgnoreCase)).Value ?? [];
 
+    /// <summary>The Summary (name) of the list's row with this Id; null when no row has it.</summary>
+    static string ListSummary(string name, string id) => Str(List(name).FirstOrDefault(r => Str(r, "Id") == id) ?? [], "Summary");
+
     static JObject Row(string id, string summary, int res = 0, string inf = null, string rowVersion = null) =>
         JObject.FromObject(new ApiData { Id = id, Summary = summary, Res = res, Inf = inf, RowVersion = rowVersion });
 
@@ -414,7 +417,7 @@ public static partial class Api
         }
         // A certificate setting is named from the list of settings its ParameterId comes from.
         if (path == "certificatesetting")
-            body["ParameterName"] = Str(List("Enums.CertSetting").FirstOrDefault(r => Str(r, "Id") == Str(body, "ParameterId")) ?? [], "Summary");
+            body["ParameterName"] = ListSummary("Enums.CertSetting", Str(body, "ParameterId"));
         var saved = Save(path, body, c);
         if (path == "currentuser") ApplyUserSettings(saved, c);
         if (path == "currentuseremail") c.User.EmailMode = (GlobalFunctions.SendByEnum)(int.TryParse(Str(saved, "SendByMenu"), out var m) ? m : 1);

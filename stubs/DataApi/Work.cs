@@ -81,16 +81,13 @@ public static partial class Api
         var bf = new BlobFile
         {
             Id = NextId(), FileName = name, FileContent = content, Size = content.Length, Created = DateTimeOffset.Now,
-            UserName = c.User.UserName, UserId = (short)c.User.UserId, TypeOfBlob = type, TypeOfBlobName = TypeName(type), EntityId = c.User.UserId, RowVersion = NewRowVersion(),
+            UserName = c.User.UserName, UserId = (short)c.User.UserId, TypeOfBlob = type, TypeOfBlobName = ListSummary("BlobTypes", ((int)type).ToString()), EntityId = c.User.UserId, RowVersion = NewRowVersion(),
         };
         bf.AddTaskResult(1, result);
         var jo = JObject.FromObject(bf, Json);
         Table("blobfile").Add(jo);
         return jo;
     }
-
-    /// <summary>The name of a blob type, from the list of blob types (null for a type not listed).</summary>
-    static string TypeName(BlobFile.BlobType type) => Str(List("BlobTypes").FirstOrDefault(r => Str(r, "Id") == ((int)type).ToString()) ?? [], "Summary");
 
     /// <summary>The type a file made for the user is kept under (MyReportsScreen lists these): one of filings, or any other.</summary>
     static BlobFile.BlobType OutputType(string entity) =>
@@ -221,7 +218,7 @@ public static partial class Api
         bf.Created ??= DateTimeOffset.Now;
         bf.UserName ??= c.User.UserName;
         bf.UserId ??= (short)c.User.UserId;
-        bf.TypeOfBlobName = TypeName(bf.TypeOfBlob) ?? bf.TypeOfBlobName;
+        bf.TypeOfBlobName = ListSummary("BlobTypes", ((int)bf.TypeOfBlob).ToString()) ?? bf.TypeOfBlobName;
         return Save("blobfile", JObject.FromObject(bf, Json), c);
     }
 
@@ -381,7 +378,7 @@ public static partial class Api
     /// </summary>
     static JObject RunTask(int task, ParamsHelper p, Caller c, BlobFile posted)
     {
-        var name = List("WorkerTaskTypes").FirstOrDefault(r => Str(r, "Id") == task.ToString()) is JObject t ? Str(t, "Summary") : $"Úloha {task}";
+        var name = ListSummary("WorkerTaskTypes", task.ToString()) ?? $"Úloha {task}";
         var entityId = p.GetString(p.GetString("EIPN") ?? "EntityToRefresh") ?? p.GetString("PodaniId");
         var entityName = p.GetString(p.GetString("ENPN") ?? "EntityName") ?? p.GetString("PodaniName");
         var req = new ApiWorkerRequest
@@ -501,7 +498,7 @@ public static partial class Api
             {
                 Id = id, Typ = typ, TypOznaceni = ((GlobalFunctions.TypPodaniEnum)typ).ToString(), TypNazev = Str(settings ?? [], "Nazev"),
                 Cil = (int?)settings?["Cil"], CilNazev = Str(settings ?? [], "CilNazev"), DruhEnumId = int.TryParse(p.GetString("EnumId"), out var d) ? d : null,
-                DruhNazev = Str(List("SubmissionKinds").FirstOrDefault(r => Str(r, "Id") == p.GetString("EnumId")) ?? [], "Summary"),
+                DruhNazev = ListSummary("SubmissionKinds", p.GetString("EnumId")),
                 DatumString = Str(header, "Summary") ?? $"{DateTime.Now:M/yyyy}", MaPolozky = items.Count > 0, Stav = 0, StavOznaceni = StavName(0),
                 UzivatelNazev = u.UserName, DatumVytvoreni = DateTime.Now, EmailString = p.GetString("Email"), Testovaci = p.GetString("Testovaci") == "1",
                 PuvodniPodani = (int?)(creator["PodaniKOprave"] as JObject)?["Id"], DetailNazev = p.GetString("Poznamka"), RowVersion = NewRowVersion(),
@@ -533,7 +530,7 @@ public static partial class Api
                 new System.Xml.Linq.XElement("Polozka", it.Properties().Where(x => x.Value.Type != JTokenType.Null)
                     .Select(x => new System.Xml.Linq.XAttribute(x.Name, x.Value.ToString())))))).ToString();
 
-    static string StavName(int stav) => List("Enums.Stav").FirstOrDefault(r => Str(r, "Id") == stav.ToString()) is JObject s ? Str(s, "Summary") : stav.ToString();
+    static string StavName(int stav) => ListSummary("Enums.Stav", stav.ToString()) ?? stav.ToString();
 
     /// <summary>Task 1006: moves the filing's state by the action asked (AkcePodaniEnum); nothing leaves this machine.</summary>
     static async Task FilingAction(ApiWorkerRequest req, ParamsHelper p, ApiUser u)
