@@ -71,6 +71,32 @@ public class MyScreenTests : BunitContext
         await cut.InvokeAsync(() => screen.DeleteEntity(item));
     }
 
+    [Theory]
+    [InlineData("ArrowDown Enter", 0)]
+    [InlineData("m ArrowDown Enter", 1)]
+    public async Task TheArrowsAndEnterOpenAMenuLinkOnlyOnceMHasStartedTheMenu(string keys, int opened)
+    {
+        await DataApiServer.Screen(this);
+        int got = 0;
+        var (cut, _) = await Shown(b =>
+        {
+            b.OpenComponent<MyMenuItem>(0);
+            b.AddComponentParameter(1, "Links", (RenderFragment)(l =>
+            {
+                l.OpenComponent<MyLink>(0);
+                l.AddComponentParameter(1, "Content", "Log");
+                l.AddComponentParameter(2, "OnClick", EventCallback.Factory.Create<MouseEventArgs>(this, () => got++));
+                l.CloseComponent();
+            }));
+            b.CloseComponent();
+        });
+        foreach (var key in keys.Split(' '))
+            await cut.InvokeAsync(() => cut.Instance.MenuKey(key));
+
+        await Task.Delay(100);
+        Assert.Equal(opened, got);
+    }
+
     [Fact]
     public async Task AMicrosoftSignInTheScreenOpensIsCompletedOnceTheAccountHasChanged()
     {

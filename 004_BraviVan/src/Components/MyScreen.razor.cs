@@ -236,6 +236,10 @@ namespace BraviVan.Components
         [JSInvokable]
         public void MenuKey(string key)
         {
+            // The arrows and Enter are the menu's only once "m" has started it; until then they
+            // are the grid's.
+            if (key != "m" && key != "Escape" && Screen?.ScreenMenu.SelectedMenuItem == null)
+                return;
             Screen?.ScreenMenu.OnKeyUp(key);
         }
 
