@@ -99,14 +99,12 @@
             return true;
         },
         IsElementHidden: id => !shown(byId(id)),
-        // The next input after the element (or the first inside it) in the same dialog; with no id, after the
-        // focused element, or the dialog's first input when focus is outside the active dialog.
+        // The next input after the element (or the first inside it) in the same dialog; with no id, the active
+        // dialog's first input (a quick add that has already focused its first field keeps it).
         FocusNextInput(id) {
-            let from = id == null ? document.activeElement : byId(id);
+            const from = byId(id);
             if (id != null && !from) return false;
-            const modal = activeModal();
-            let root = (from && from.closest('.modal')) || modal || document.body;
-            if (id == null && modal && !(from && modal.contains(from))) { root = modal; from = null; }
+            const root = (from && from.closest('.modal')) || activeModal() || document.body;
             const next = Array.from(root.querySelectorAll(inputSelector)).filter(isInput)
                 .find(el => !from || (from.compareDocumentPosition(el) & Node.DOCUMENT_POSITION_FOLLOWING));
             if (!next) return false;
