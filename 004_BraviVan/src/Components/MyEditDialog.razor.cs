@@ -1033,12 +1033,13 @@ namespace BraviVan.Components
       else
       {
         // When the setting keeps the dialog open after update, saving also marks the next record
-        // to be opened; a save made while closing does not.
+        // to be opened; a save made while closing, or one that is refused, does not.
         if (!UpdateAndClose && !closing)
         {
           NextEntity = true;
         }
         await SubmitChanges.InvokeAsync(this);
+        if (!ChangesCommited) { NextEntity = false; }
       }
     }
     public async Task<bool> CommitChanges<T>(object[] p_CloseParamArray = null) where T : ApiDataBase, new()
