@@ -232,12 +232,15 @@ public class AccountTests : BunitContext
     [Fact]
     public async Task LogoutSignsOutAndEndsAtConnect()
     {
+        JSInterop.Mode = JSRuntimeMode.Loose;
         Services.GetRequiredService<MyAuthenticationStateProvider>().Login(await SignIn.SignInInteractively(System.Threading.CancellationToken.None));
         var logout = Render<Logout>();
 
         var nav = Services.GetRequiredService<BunitNavigationManager>();
         await DataApiServer.Until(() => Assert.Equal("http://localhost/connect", nav.Uri));
         Assert.Null(MyAuthenticationStateProvider.UserInfoFile.Read());
+        // The next connect is a fresh sign-in, not a second redirect for the same page.
+        Assert.Contains(JSInterop.Invocations["localStorageHandler.removeItem"], i => ConnectApi.ConnectionStateName.Equals(i.Arguments[0]));
     }
 
     [Fact]

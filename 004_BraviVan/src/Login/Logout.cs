@@ -1,10 +1,12 @@
 using Microsoft.AspNetCore.Components;
+using Microsoft.JSInterop;
 
 namespace BraviVan.Login
 {
     /// <summary>
     /// The "logout" page (ConnectApi's Sign out, MyScreenData.Logout): removes the signed-in
-    /// accounts and the stored token, then returns to connect.
+    /// accounts, the stored token and connect's record of redirects (a deliberate sign-out starts a
+    /// fresh sign-in), then returns to connect.
     /// </summary>
     [Route("/logout")]
     public class Logout : ComponentBase
@@ -15,11 +17,14 @@ namespace BraviVan.Login
         private MyAuthenticationStateProvider AuthStateProvider { get; set; }
         [Inject]
         private AuthService authService { get; set; }
+        [Inject]
+        private IJSRuntime JSRuntime { get; set; }
 
         protected override async Task OnInitializedAsync()
         {
             await authService.LogoutAsync();
             AuthStateProvider.Logout();
+            await ValidTokens.RemoveLocalStorageItem(JSRuntime, ConnectApi.ConnectionStateName);
             Navigation.NavigateTo("connect");
         }
     }
