@@ -268,6 +268,10 @@ namespace BraviVan.API
 
     public async ValueTask DisposeAsync()
     {
+      if(Screen != null)
+      {
+        Screen.OnRequestChanged -= Screen_OnRequestChanged;
+      }
       await HubConnection.DisposeAsync();
       GC.SuppressFinalize(this);
     }
