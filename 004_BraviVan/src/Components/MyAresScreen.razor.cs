@@ -208,7 +208,7 @@ namespace BraviVan.Components
                 if (paramArray.Length > 1)
                 {
                     IsResidence = (bool)paramArray[1];
-                    Params.AddValue("Residence", true);
+                    Params.AddValue("Residence", IsResidence);
                 }
                 else
                 {
