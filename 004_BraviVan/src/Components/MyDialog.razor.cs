@@ -224,6 +224,7 @@ namespace BraviVan.Components
         [Parameter]
         public RenderFragment Buttons { get; set; }
         private bool m_IsActive;
+        private DotNetObjectReference<MyDialog> m_FocusInRef;
 
         protected override void OnParametersSet()
         {
@@ -262,7 +263,7 @@ namespace BraviVan.Components
             // The focus-in callback is registered only on Android. JavaScript then calls
             // FocusOnInput and NoFocusOnInput to hide or show the footer.
             if (MyAppData.Instance.IsAndroid)
-               await Screen.Jsh.JSRuntime.InvokeAsync<object>("window.windowFocusIn.addEvent", DotNetObjectReference.Create(this));
+               await Screen.Jsh.JSRuntime.InvokeAsync<object>("window.windowFocusIn.addEvent", m_FocusInRef = DotNetObjectReference.Create(this));
             // Removing before adding keeps at most one subscription of this instance on the shared
             // Screen event.
             Screen.OnKeydown -=Screen_OnKeydown;
@@ -359,6 +360,7 @@ namespace BraviVan.Components
             // skipped.
             if (Screen != null)
                 Screen.OnKeydown -= Screen_OnKeydown;
+            m_FocusInRef?.Dispose();
             // The class has no finalizer; this only suppresses finalization for the object.
             GC.SuppressFinalize(this);
         }
