@@ -38,6 +38,18 @@ public class FilesTests : BunitContext
     }
 
     [Fact]
+    public async Task AFileGridOfTheFirstBlobTypeFollowsItsRecord()
+    {
+        var screen = await DataApiServer.Screen(this);
+        await screen.SubmitChanges(new BlobFile { FileName = "prvni.bin", FileContent = [1], EntityId = 4713 });
+        await screen.SubmitChanges(new BlobFile { FileName = "druhy.bin", FileContent = [2], EntityId = 4714 });
+        var grid = Render<MyFileGrid>(p => p.AddCascadingValue("Screen", screen).Add(g => g.EntityId, 4713L));
+        grid.WaitForAssertion(() => Assert.Contains("prvni.bin", grid.Markup), TimeSpan.FromSeconds(10));
+        grid.Render(p => p.Add(g => g.EntityId, 4714L));
+        grid.WaitForAssertion(() => Assert.Contains("druhy.bin", grid.Markup), TimeSpan.FromSeconds(10));
+    }
+
+    [Fact]
     public async Task AStoredImageIsReplacedByAnUploadedFile()
     {
         var screen = await DataApiServer.Screen(this);

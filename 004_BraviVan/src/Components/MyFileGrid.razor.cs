@@ -34,7 +34,7 @@ namespace BraviVan.Components
         protected override void OnParametersSet()
         {
             bool valueChanged = false;
-            if (m_typeOfBlob != TypeOfBlob)
+            if (!typeOfBlobSet || m_typeOfBlob != TypeOfBlob)
             {
                 m_typeOfBlob = TypeOfBlob;
                 if (Params == null)
