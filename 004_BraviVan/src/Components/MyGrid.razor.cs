@@ -477,7 +477,10 @@ namespace BraviVan.Components
                             builder.AddAttribute(160, "title", Screen.Locate("OdstranitVybrane"));
                             builder.AddAttribute(161, "onclick", EventCallback.Factory.Create<MouseEventArgs>(this, async () =>
                             {
-                                await DeleteAll();
+                                if (CanDelete)
+                                {
+                                    await DeleteAll();
+                                }
                             }));
                             builder.CloseElement();
                             builder.CloseElement();
@@ -1938,6 +1941,8 @@ namespace BraviVan.Components
 
         public IEnumerable<MyGridItem>? GridItems { get; set; }
 
+        private DotNetObjectReference<MyGrid>? resizeRef;
+
         #region Render data defition
 
 
@@ -1978,7 +1983,8 @@ namespace BraviVan.Components
 
                 // Registers this component with the browser so that a window resize calls
                 // BrowserWindowResized.
-                await Screen.Jsh.JSRuntime.InvokeAsync<object>("windowResizeHandler.addEvent", DotNetObjectReference.Create(this));
+                resizeRef = DotNetObjectReference.Create(this);
+                await Screen.Jsh.JSRuntime.InvokeAsync<object>("windowResizeHandler.addEvent", resizeRef);
 
             }
             catch (Exception e)
@@ -2009,6 +2015,8 @@ namespace BraviVan.Components
             this.Pages = null;
             m_Data = null;
             this.RowHeight = null;
+            resizeRef?.Dispose();
+            resizeRef = null;
 
             GC.SuppressFinalize(this);
         }
@@ -2725,6 +2733,7 @@ namespace BraviVan.Components
         {
             if (item == null) { return; }
             ShowDropdown = false;
+            MarkedItem = null;
             Render();
 
 
