@@ -162,9 +162,9 @@ namespace BraviVan.Components
             
             if (mc?.InputType == MyControl.TypeOfInput.longType || mc?.InputType==MyControl.TypeOfInput.decimalType)
             {
-                // Convert.ToDecimal turns a null Value into 0, so stepping an empty field starts
-                // from 0. For example, with Step 1, plus gives 1.
-                decimal val = Convert.ToDecimal(Value);
+                // A null or empty Value counts as 0, so stepping an empty field starts from 0.
+                // For example, with Step 1, plus gives 1.
+                decimal val = GlobalFunctions.IsNullString(Value as string) ? 0 : Convert.ToDecimal(Value);
                 if (plus) val = val + Step;
                 else val = val - Step;
                 Value = val;
