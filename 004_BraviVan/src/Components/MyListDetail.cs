@@ -60,7 +60,12 @@ public class MyListDetail : ComponentBase
         {
             // Switching between list and detail clears the loading state. A cascaded Screen is
             // required here.
-            Changing = false;
+            if (Changing)
+            {
+                Changing = false;
+                m_Changing = false;
+                ChangingChanged.InvokeAsync(false);
+            }
             m_HideList = HideList;
             Screen!.RenderGrids();
             HideListChanged.InvokeAsync(HideList);
