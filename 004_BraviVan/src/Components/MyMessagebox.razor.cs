@@ -67,6 +67,10 @@ namespace BraviVan.Components
         protected override void OnParametersSet()
         {
             base.OnParametersSet();
+            if (!string.IsNullOrEmpty(Message) && !Message.Contains("<br>"))
+            {
+                Message = Message.Replace(Environment.NewLine, "<br>");
+            }
             // Focus moves only on the hidden-to-shown transition, not on every parameter update
             // while open.
             if (m_IsShown != IsShown)
