@@ -101,9 +101,9 @@ namespace BraviVan.Components
                 }
                 if (changed)
                 {
-                    // Reports the requested value, not ActivePageNr, so after an unselect the
-                    // parent receives the old tab number while SelectedItemChanged receives null.
-                    SelectedTabChanged.InvokeAsync(value);
+                    // Reports ActivePageNr, so after an unselect the parent receives -1 while
+                    // SelectedItemChanged receives null.
+                    SelectedTabChanged.InvokeAsync(ActivePageNr);
                     SelectedItemChanged.InvokeAsync(Pages.Where(e => e.TabNr == ActivePageNr).FirstOrDefault());
                 }
                 // Focus runs on every set, including when nothing changed.
