@@ -10,12 +10,14 @@ namespace BraviVan.Components
     /// Wraps child content in a div with a unique id so script code can detect clicks that land
     /// outside that div and call back into this component.
     /// </summary>
-    public class OutsideHandleContainer :ComponentBase
+    public class OutsideHandleContainer :ComponentBase, IDisposable
     {
 
         [Inject] private IJSRuntime JSRuntime { get; set; }
 
         private string Id { get; set; } = Guid.NewGuid().ToString();
+
+        private DotNetObjectReference<OutsideHandleContainer> _objRef;
 
 
         [Parameter]
@@ -27,7 +29,14 @@ namespace BraviVan.Components
         protected override async Task OnInitializedAsync()
         {
             // Call JavaScript function to set up the event listener
-            await JSRuntime.InvokeAsync<object>("outsideClickHandler.addEvent", Id, DotNetObjectReference.Create(this));
+            _objRef = DotNetObjectReference.Create(this);
+            await JSRuntime.InvokeAsync<object>("outsideClickHandler.addEvent", Id, _objRef);
+        }
+
+        public void Dispose()
+        {
+            _objRef?.Dispose();
+            _objRef = null;
         }
 
         [JSInvokable]
