@@ -66,6 +66,8 @@ namespace BraviVan.Components
                     // Set to None first so the panel shows the loading text while the settings
                     // load below.
                     DetailType = DetailTypeEnum.None;
+                    ShowType = ShowTypeEnum.none;
+                    itemsmultiselect = false;
                     m_Vybrany = Vybrany;
                     // Points the items grid's query at this filing, so the grid lists only this
                     // filing's items.
@@ -200,7 +202,14 @@ namespace BraviVan.Components
                 // Forces PDF view first, because the viewer exists only in that layout.
                 RefreshPdf = true;
                 StateHasChanged();
-                await Screen.RefreshEntity(Attachment);
+                try
+                {
+                    await Screen.RefreshEntity(Attachment);
+                }
+                catch (Exception ex)
+                {
+                    Screen.ShowError(ex, false);
+                }
                 RefreshPdf = false;
                 StateHasChanged();
             }
