@@ -223,6 +223,10 @@ namespace BraviVan.Components
                         _creator = Creator;
                         // A new creator clears an earlier close of the single item.
                         showAll = false;
+                        // A new creator starts from empty filters. The grid keeps its own
+                        // Params object, so the values are cleared in place.
+                        Param.AddValue("TypPodani", null);
+                        Param.AddValue("PodaniString", null);
 
                         // Clears the selection, which also resets the title to the default.
                         Vybrany = null;
