@@ -96,11 +96,13 @@ namespace BraviVan.Login {
                 // Without a stored user name, the identity stays unauthenticated, an empty
                 // ClaimsIdentity.
                 if (state?.UserName != null) {
-                    var claims = new Claim[] {
-                        new Claim("http://schemas.xmlsoap.org/ws/2005/05/identity/claims/name",state.UserName),
-                        new Claim("emails",state.Email),
-                        new Claim("oid",state.Oid)
+                    // A claim whose stored value is missing is left out, so UserToken reports the
+                    // missing email or oid itself.
+                    var claims = new List<Claim> {
+                        new Claim("http://schemas.xmlsoap.org/ws/2005/05/identity/claims/name",state.UserName)
                     };
+                    if (state.Email != null) claims.Add(new Claim("emails",state.Email));
+                    if (state.Oid != null) claims.Add(new Claim("oid",state.Oid));
                     // Setting an authentication type is what makes IsAuthenticated true.
                     identity = new ClaimsIdentity(claims, "Server authentication");
                 }
