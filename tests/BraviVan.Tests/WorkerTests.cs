@@ -16,6 +16,7 @@ public class WorkerTests
     [Theory]
     [InlineData(5, 3, true)]
     [InlineData(5, 10, false)]
+    [InlineData(90, 95, false)]
     public void OnlyTheNewestMessageSetsTheCountAndAStaleOneOfTheSameRequestIsDropped(int firstMinutesAgo, int secondMinutesAgo, bool secondTaken)
     {
         var cache = new WorkerHubCache(0);

@@ -225,7 +225,7 @@ namespace BraviVan.Login {
             if (!Requests.ContainsKey(request.Id)) {
                 Requests.Add(request.Id, request.Timestamp);
             }
-            foreach (var ff in Requests.Where(e => e.Value < DateTimeOffset.Now.AddHours(-1)).ToList()) {
+            foreach (var ff in Requests.Where(e => e.Key != request.Id && e.Value < DateTimeOffset.Now.AddHours(-1)).ToList()) {
                 Requests.Remove(ff.Key);
             }
             // A message older than the stored one for the same id returns null, so stale updates
