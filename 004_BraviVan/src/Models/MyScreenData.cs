@@ -1473,8 +1473,8 @@ namespace BraviVan.Models
                             });
                     }
             }
-            // The loop runs unguarded, so a null Messages would throw here.
-            foreach (var item in Messages.Keys)
+            // A null Messages leaves nothing to reset here.
+            foreach (var item in Messages?.Keys ?? Enumerable.Empty<string>())
             {
                 SetValidationShown(entityName, item, false);
             }
@@ -1711,7 +1711,7 @@ namespace BraviVan.Models
                     if ((ngin + 1) >= grs.Count)
                     {
                         if (dbr == null)
-                            ngin = 0;
+                            ngin = grs.Count > 0 ? 0 : -1;
                         else
                         {
                             ngin = -1;
