@@ -13,7 +13,7 @@ namespace BraviVan.Components
     /// JavaScript helper.
     /// </summary>
     [Route("/bireport/{Id}")]
-    public  class MyBIReport:ComponentBase
+    public  class MyBIReport:ComponentBase, IDisposable
     {
         [Parameter] public string Id { get; set; }
 
@@ -23,6 +23,8 @@ namespace BraviVan.Components
         /// Random element id so several reports on one page do not collide.
         /// </summary>
         string elid = Guid.NewGuid().ToString();
+
+        private DotNetObjectReference<MyBIReport> _objRef;
 
 
         public BiReportBlazor Report { get; set; }
@@ -42,8 +44,8 @@ namespace BraviVan.Components
 
                 title = Report.Summary;
                 // Passes a reference to this component so the script can call OnError and
-                // OnLoaded; the reference is not disposed here.
-                await screen.Jsh.JSRuntime.InvokeAsync<object>("reportBI.embedPowerBIReport", Report.AccessToken, Report.EmbedUrl, elid, DotNetObjectReference.Create(this));
+                // OnLoaded; the reference is disposed with the component.
+                await screen.Jsh.JSRuntime.InvokeAsync<object>("reportBI.embedPowerBIReport", Report.AccessToken, Report.EmbedUrl, elid, _objRef = DotNetObjectReference.Create(this));
             }
 
             catch (Exception e)
@@ -59,6 +61,12 @@ namespace BraviVan.Components
         public void OnError(string args)
         {
             Screen.ShowError(new MyException(args));
+        }
+
+        public void Dispose()
+        {
+            _objRef?.Dispose();
+            _objRef = null;
         }
 
         [JSInvokable]

@@ -11,10 +11,12 @@ namespace BraviVan.Components
     /// Hosts a JavaScript rich text editor in a div; the div's unique id lets several editors share
     /// a page.
     /// </summary>
-    public class MyTextEditor : ComponentBase
+    public class MyTextEditor : ComponentBase, IDisposable
     {
 
         private string Id = Guid.NewGuid().ToString();
+
+        private DotNetObjectReference<MyTextEditor> _objRef;
 
         protected override void BuildRenderTree(Microsoft.AspNetCore.Components.Rendering.RenderTreeBuilder __builder)
         {
@@ -42,8 +44,14 @@ namespace BraviVan.Components
             if (firstRender)
             {
                 await Screen.Jsh.JSRuntime.InvokeAsync<object>("pelleditor.init",
-                    Id, HtmlValue, DotNetObjectReference.Create(this));
+                    Id, HtmlValue, _objRef = DotNetObjectReference.Create(this));
             }
+        }
+
+        public void Dispose()
+        {
+            _objRef?.Dispose();
+            _objRef = null;
         }
 
         /// <summary>
