@@ -101,7 +101,7 @@ namespace BraviVan.Components
         /// Dialog show time ticks
         /// </summary>
         public long? ShowTimeTicks { get; private set; } = null;
-        private bool ACTDS = false;
+        private bool ActiveDialogSet = false;
         /// <summary>
         /// Selected dialog tab index
         /// </summary>
@@ -142,7 +142,7 @@ namespace BraviVan.Components
                 this.CloseArgs = null;
                 // Clearing this flag lets OnAfterRenderAsync register the dialog as active and
                 // focus it once more after this showing.
-                this.ACTDS = false;
+                this.ActiveDialogSet = false;
                 // A fresh instance of the same screen type is created on every show, so field
                 // values from the previous opening never carry over. DialogScreen must already be
                 // set (via the parameter), otherwise GetType throws and the error is shown instead
@@ -191,9 +191,9 @@ namespace BraviVan.Components
             // This runs once per showing, after MyDialog has reported itself through OnShown or
             // the reference capture. Without the flag, focus would be taken back on every
             // re-render.
-            if (!this.ACTDS && this.Dialog != null)
+            if (!this.ActiveDialogSet && this.Dialog != null)
             {
-                this.ACTDS = true;
+                this.ActiveDialogSet = true;
                 this.Screen.SetActiveDialog(this);
                 await Screen.Jsh.FocusElement(this.Dialog?.Id);
             }
