@@ -29,7 +29,7 @@ namespace BraviVan.Components
             // Sequence numbers must stay constant literals so the renderer can diff frames between
             // renders.
             __builder.OpenComponent<MyEditDialog>(0);
-            __builder.AddComponentParameter(1, "EditScreen", (object)this);
+            __builder.AddComponentParameter(1, "EditScreen", this);
             __builder.AddComponentParameter(2, "OnShown", EventCallback.Factory.Create<object>(this, OnShown));
             __builder.AddComponentParameter(3, "HideDelete", true);
             __builder.AddComponentParameter(4, "SubmitChanges", EventCallback.Factory.Create<MyEditDialog>(this, SubmitChanges));

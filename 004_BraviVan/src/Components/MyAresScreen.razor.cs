@@ -34,11 +34,11 @@ namespace BraviVan.Components
 		protected override void BuildRenderTree(Microsoft.AspNetCore.Components.Rendering.RenderTreeBuilder __builder)
         {
             __builder.OpenComponent<MyScreenDialog>(0);
-            __builder.AddComponentParameter(1, "DialogScreen", Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<object>(((object)(this))));
-            __builder.AddComponentParameter(2, "OnShown", (object)Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<Microsoft.AspNetCore.Components.EventCallback<object[]>>(Microsoft.AspNetCore.Components.EventCallback.Factory.Create<object[]>(this, OnShown)));
-            __builder.AddComponentParameter(3, "DialogTitle", (object)"Vyhledat v ARES");
-            __builder.AddComponentParameter(4, "Height", (object)Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<MyDialog.HeightType>(MyDialog.HeightType.small));
-            __builder.AddComponentParameter(5, "Width", (object)Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<MyDialog.WidthType>(MyDialog.WidthType.small));
+            __builder.AddComponentParameter(1, "DialogScreen", Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<object>(this));
+            __builder.AddComponentParameter(2, "OnShown", Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<Microsoft.AspNetCore.Components.EventCallback<object[]>>(Microsoft.AspNetCore.Components.EventCallback.Factory.Create<object[]>(this, OnShown)));
+            __builder.AddComponentParameter(3, "DialogTitle", "Vyhledat v ARES");
+            __builder.AddComponentParameter(4, "Height", Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<MyDialog.HeightType>(MyDialog.HeightType.small));
+            __builder.AddComponentParameter(5, "Width", Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<MyDialog.WidthType>(MyDialog.WidthType.small));
             __builder.AddAttribute(6, "DialogContent", (Microsoft.AspNetCore.Components.RenderFragment<BraviVan.Models.MyScreenData>)((screen) => (__builder2) =>
             {
                 __builder2.OpenElement(7, "div");
@@ -49,24 +49,24 @@ namespace BraviVan.Components
                 if (IsResidence)
                 {
                     __builder2.OpenComponent<MyFilter>(9);
-                    __builder2.AddComponentParameter(10, "Params", (object)Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<ParamsHelper>(Params));
+                    __builder2.AddComponentParameter(10, "Params", Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<ParamsHelper>(Params));
                     __builder2.AddAttribute(11, "Items", (Microsoft.AspNetCore.Components.RenderFragment)((__builder3) =>
                     {
                         __builder3.OpenComponent<MyFilterItem>(12);
-                        __builder3.AddComponentParameter(13, "ControlType", (object)Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<MyFilter.Control>(MyFilter.Control.textbox));
-                        __builder3.AddComponentParameter(14, "ParamName", (object)Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<string>("ComboSummary"));
-                        __builder3.AddComponentParameter(15, "Caption", (object)"Zadejte ulici, obec...");
-                        __builder3.AddComponentParameter(16, "Width", (object)"248px");
+                        __builder3.AddComponentParameter(13, "ControlType", Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<MyFilter.Control>(MyFilter.Control.textbox));
+                        __builder3.AddComponentParameter(14, "ParamName", Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<string>("ComboSummary"));
+                        __builder3.AddComponentParameter(15, "Caption", "Zadejte ulici, obec...");
+                        __builder3.AddComponentParameter(16, "Width", "248px");
                         __builder3.CloseComponent();
                     }));
                     __builder2.CloseComponent();
                     __builder2.AddMarkupContent(17, "\r\n                ");
                     __builder2.OpenComponent<MyGrid>(18);
-                    __builder2.AddComponentParameter(19, "Params", (object)Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<ParamsHelper>(Params));
-                    __builder2.AddComponentParameter(20, "LoadData", (object)Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<Microsoft.AspNetCore.Components.EventCallback<MyGrid>>(EventCallback.Factory.Create<MyGrid>(this, LoadData)));
-                    __builder2.AddComponentParameter(21, "ShowRemove", (object)Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<bool>(false));
-                    __builder2.AddComponentParameter(22, "SelectedItemChange", (object)Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<Microsoft.AspNetCore.Components.EventCallback<object>>(EventCallback.Factory.Create<object>(this, SelectedChanged)));
-                    __builder2.AddComponentParameter(23, "TypeOfGrid", (object)Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<MyGrid.GridType>(MyGrid.GridType.list));
+                    __builder2.AddComponentParameter(19, "Params", Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<ParamsHelper>(Params));
+                    __builder2.AddComponentParameter(20, "LoadData", Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<Microsoft.AspNetCore.Components.EventCallback<MyGrid>>(EventCallback.Factory.Create<MyGrid>(this, LoadData)));
+                    __builder2.AddComponentParameter(21, "ShowRemove", Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<bool>(false));
+                    __builder2.AddComponentParameter(22, "SelectedItemChange", Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<Microsoft.AspNetCore.Components.EventCallback<object>>(EventCallback.Factory.Create<object>(this, SelectedChanged)));
+                    __builder2.AddComponentParameter(23, "TypeOfGrid", Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<MyGrid.GridType>(MyGrid.GridType.list));
                     __builder2.AddAttribute(24, "Columns", (Microsoft.AspNetCore.Components.RenderFragment)((__builder3) =>
                     {
                         __builder3.OpenComponent<MyColumn>(25);
@@ -92,24 +92,24 @@ namespace BraviVan.Components
                 else
                 {
                     __builder2.OpenComponent<MyFilter>(32);
-                    __builder2.AddComponentParameter(33, "Params", (object)Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<ParamsHelper>(Params));
+                    __builder2.AddComponentParameter(33, "Params", Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<ParamsHelper>(Params));
                     __builder2.AddAttribute(34, "Items", (Microsoft.AspNetCore.Components.RenderFragment)((__builder3) =>
                     {
                         __builder3.OpenComponent<MyFilterItem>(35);
-                        __builder3.AddComponentParameter(36, "ControlType", (object)Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<MyFilter.Control>(MyFilter.Control.textbox));
-                        __builder3.AddComponentParameter(37, "ParamName", (object)Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<string>("ComboSummary"));
-                        __builder3.AddComponentParameter(38, "Caption", (object)"Zadejte IČO nebo část názvu");
-                        __builder3.AddComponentParameter(39, "Width", (object)"300px");
+                        __builder3.AddComponentParameter(36, "ControlType", Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<MyFilter.Control>(MyFilter.Control.textbox));
+                        __builder3.AddComponentParameter(37, "ParamName", Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<string>("ComboSummary"));
+                        __builder3.AddComponentParameter(38, "Caption", "Zadejte IČO nebo část názvu");
+                        __builder3.AddComponentParameter(39, "Width", "300px");
                         __builder3.CloseComponent();
                     }));
                     __builder2.CloseComponent();
                     __builder2.AddMarkupContent(40, "\r\n                ");
                     __builder2.OpenComponent<MyGrid>(41);
-                    __builder2.AddComponentParameter(42, "Params", (object)Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<ParamsHelper>(Params));
-                    __builder2.AddComponentParameter(43, "LoadData", (object)Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<Microsoft.AspNetCore.Components.EventCallback<MyGrid>>(EventCallback.Factory.Create<MyGrid>(this, LoadData)));
-                    __builder2.AddComponentParameter(44, "ShowRemove", (object)Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<bool>(false));
-                    __builder2.AddComponentParameter(45, "SelectedItemChange", (object)Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<Microsoft.AspNetCore.Components.EventCallback<object>>(EventCallback.Factory.Create<object>(this, SelectedChanged)));
-                    __builder2.AddComponentParameter(46, "TypeOfGrid", (object)Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<MyGrid.GridType>(MyGrid.GridType.list));
+                    __builder2.AddComponentParameter(42, "Params", Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<ParamsHelper>(Params));
+                    __builder2.AddComponentParameter(43, "LoadData", Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<Microsoft.AspNetCore.Components.EventCallback<MyGrid>>(EventCallback.Factory.Create<MyGrid>(this, LoadData)));
+                    __builder2.AddComponentParameter(44, "ShowRemove", Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<bool>(false));
+                    __builder2.AddComponentParameter(45, "SelectedItemChange", Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<Microsoft.AspNetCore.Components.EventCallback<object>>(EventCallback.Factory.Create<object>(this, SelectedChanged)));
+                    __builder2.AddComponentParameter(46, "TypeOfGrid", Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<MyGrid.GridType>(MyGrid.GridType.list));
                     __builder2.AddAttribute(47, "Columns", (Microsoft.AspNetCore.Components.RenderFragment)((__builder3) =>
                     {
                         __builder3.OpenComponent<MyColumn>(48);
@@ -167,18 +167,18 @@ namespace BraviVan.Components
                 if (!IsResidence && okadisabled)
                 {
                     __builder2.OpenComponent<MyButton>(72);
-                    __builder2.AddComponentParameter(73, "Image", (object)"share");
-                    __builder2.AddComponentParameter(74, "OnClickButton", (object)Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<Microsoft.AspNetCore.Components.EventCallback>(EventCallback.Factory.Create(this, ()=> { Screen.CloseDialog(this, MyScreenDialog.DiagResult.none); })));
-                    __builder2.AddComponentParameter(75, "Title", (object)"Přeskočit");
+                    __builder2.AddComponentParameter(73, "Image", "share");
+                    __builder2.AddComponentParameter(74, "OnClickButton", Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<Microsoft.AspNetCore.Components.EventCallback>(EventCallback.Factory.Create(this, ()=> { Screen.CloseDialog(this, MyScreenDialog.DiagResult.none); })));
+                    __builder2.AddComponentParameter(75, "Title", "Přeskočit");
                     __builder2.CloseComponent();
                 }
                 __builder2.OpenComponent<MyButton>(76);
-                __builder2.AddComponentParameter(77, "Image", (object)"check");
-                __builder2.AddComponentParameter(78, "OnClickButton", (object)Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<Microsoft.AspNetCore.Components.EventCallback>(EventCallback.Factory.Create(this,()=> { OK(); })));
-                __builder2.AddComponentParameter(79, "Title", (object)"OK");
+                __builder2.AddComponentParameter(77, "Image", "check");
+                __builder2.AddComponentParameter(78, "OnClickButton", Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<Microsoft.AspNetCore.Components.EventCallback>(EventCallback.Factory.Create(this,()=> { OK(); })));
+                __builder2.AddComponentParameter(79, "Title", "OK");
                 // Disabled is re-evaluated on each render, so the button enables after the
                 // re-render that follows SelectedChanged.
-                __builder2.AddComponentParameter(80, "IsDisabled", (object)Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<bool>(okadisabled));
+                __builder2.AddComponentParameter(80, "IsDisabled", Microsoft.AspNetCore.Components.CompilerServices.RuntimeHelpers.TypeCheck<bool>(okadisabled));
                 __builder2.CloseComponent();
             }
             ));

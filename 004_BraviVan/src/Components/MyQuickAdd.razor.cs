@@ -278,7 +278,7 @@ namespace BraviVan.Components
                             content.OpenComponent<MySummaryBox>(91);
                             content.AddComponentParameter(92, "Id", item.Id);
                             content.AddComponentParameter(93, "Caption", item.PropertyCaption);
-                            content.AddComponentParameter(94, "DefaultValue", (object)item.StringValue);
+                            content.AddComponentParameter(94, "DefaultValue", item.StringValue);
                             content.CloseComponent();
                             content.CloseElement();
                         }

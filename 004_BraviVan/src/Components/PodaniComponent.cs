@@ -574,7 +574,7 @@ namespace BraviVan.Components
         private void AddTextbox(RenderTreeBuilder builder, int sequence, string propertyName, bool noLabel, bool hideWhenNull)
         {
             builder.OpenComponent<MyTextbox>(sequence);
-            builder.AddAttribute(sequence + 1, "Entity", (object)Vybrany);
+            builder.AddAttribute(sequence + 1, "Entity", Vybrany);
             builder.AddAttribute(sequence + 2, "PropertyName", propertyName);
             int next = sequence + 3;
             if (noLabel)

@@ -30,7 +30,7 @@ public class EditCurrentUser : ComponentBase
 		builder.OpenComponent<MyEditDialog>(0);
 		// The dialog receives this component as its edit screen so it can call back into OnShown
 		// and SubmitChanges.
-		builder.AddComponentParameter(1, "EditScreen", (object)this);
+		builder.AddComponentParameter(1, "EditScreen", this);
 		builder.AddComponentParameter(2, "OnShown", EventCallback.Factory.Create<object>(this, OnShown));
 		builder.AddComponentParameter(3, "SubmitChanges", EventCallback.Factory.Create<MyEditDialog>(this, SubmitChanges));
 		builder.AddComponentParameter(4, "HideDelete", true);

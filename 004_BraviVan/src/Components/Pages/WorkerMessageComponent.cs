@@ -30,26 +30,26 @@ public class WorkerMessageComponent : ComponentBase
             __builder.AddAttribute(1, "class", "d-flex flex-row");
             __builder.AddAttribute(2, "style", "margin-top:-10px;");
             __builder.OpenComponent<MyTextbox>(3);
-            __builder.AddComponentParameter(4, "Entity", (object)Request);
-            __builder.AddComponentParameter(5, "PropertyName", (object)"WorkerTaskName");
+            __builder.AddComponentParameter(4, "Entity", Request);
+            __builder.AddComponentParameter(5, "PropertyName", "WorkerTaskName");
             __builder.CloseComponent();
             __builder.AddMarkupContent(6, "\r\n        ");
             __builder.OpenComponent<MyTextbox>(7);
-            __builder.AddComponentParameter(8, "Entity", (object)Request);
-            __builder.AddComponentParameter(9, "PropertyName", (object)"UserName");
+            __builder.AddComponentParameter(8, "Entity", Request);
+            __builder.AddComponentParameter(9, "PropertyName", "UserName");
             __builder.CloseComponent();
             if (!Request.StartDate.HasValue)
             {
                 __builder.OpenComponent<MyTextbox>(10);
-                __builder.AddComponentParameter(11, "Entity", (object)Request);
-                __builder.AddComponentParameter(12, "PropertyName", (object)"RequestDate");
+                __builder.AddComponentParameter(11, "Entity", Request);
+                __builder.AddComponentParameter(12, "PropertyName", "RequestDate");
                 __builder.CloseComponent();
             }
             else
             {
                 __builder.OpenComponent<MyTextbox>(13);
-                __builder.AddComponentParameter(14, "Entity", (object)Request);
-                __builder.AddComponentParameter(15, "PropertyName", (object)"StartDate");
+                __builder.AddComponentParameter(14, "Entity", Request);
+                __builder.AddComponentParameter(15, "PropertyName", "StartDate");
                 __builder.CloseComponent();
             }
             __builder.CloseElement();
@@ -118,7 +118,7 @@ public class WorkerMessageComponent : ComponentBase
                 __builder.CloseElement();
                 __builder.AddMarkupContent(48, "\r\n                ");
                 __builder.OpenComponent<ComponentFromString>(49);
-                __builder.AddComponentParameter(50, "ContentString", (object)$"{dataItem.Message.Replace(Environment.NewLine, "<br>")}");
+                __builder.AddComponentParameter(50, "ContentString", dataItem.Message.Replace(Environment.NewLine, "<br>"));
                 __builder.CloseComponent();
                 __builder.CloseElement();
                 if (!dataItem.BlobFileString.IsNullString())
@@ -130,7 +130,7 @@ public class WorkerMessageComponent : ComponentBase
                     __builder.AddAttribute(53, "onmouseover", "this.style.cursor = 'pointer';");
                     __builder.AddAttribute(54, "onclick", EventCallback.Factory.Create(this, () => { DownloadFile(blobFile); }));
                     __builder.OpenComponent<MyFileImage>(55);
-                    __builder.AddComponentParameter(56, "File", (object)blobFile);
+                    __builder.AddComponentParameter(56, "File", blobFile);
                     __builder.CloseComponent();
                     __builder.AddMarkupContent(57, "\r\n                    ");
                     __builder.OpenElement(58, "span");
