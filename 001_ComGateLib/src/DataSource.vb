@@ -86,9 +86,7 @@ Public Class DataSource
 
         Dim stringContent As String = Await result.Content.ReadAsStringAsync()
 
-        Dim data As T = JsonConvert.DeserializeObject(Of T)(stringContent)
-
-        Return data
+        Return JsonConvert.DeserializeObject(Of T)(stringContent)
 
     End Function
 

@@ -12,11 +12,10 @@ Public Class TerminalResponse
         Get
             ' Milliseconds become ticks at 10,000 ticks per millisecond, so 1,500 becomes
             ' 15,000,000.
-            Dim javaTimeStamp As Long = DateTime * 10000
-            Dim timeSpan As New DateTime(1970, 1, 1, 0, 0, 0, 0, DateTimeKind.Utc)
+            Dim ticks As Long = DateTime * 10000
+            Dim epoch As New DateTime(1970, 1, 1, 0, 0, 0, 0, DateTimeKind.Utc)
             ' The UTC result is converted to this machine's local time zone.
-            Dim timeSpanLocal = timeSpan.AddTicks(javaTimeStamp).ToLocalTime
-            Return timeSpanLocal
+            Return epoch.AddTicks(ticks).ToLocalTime
         End Get
     End Property
     <JsonProperty("isOnline")> Public Property IsOnline As Integer

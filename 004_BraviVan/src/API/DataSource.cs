@@ -692,8 +692,7 @@ namespace BraviVan.API
             var p = ParamsHelper.CreateQueryParams("Insert");
             p.LoadData();
 
-            var rr = (await GetDataAsyncExe<ApiUser>(p, Token)).FirstOrDefault();
-            return rr;
+            return (await GetDataAsyncExe<ApiUser>(p, Token)).FirstOrDefault();
 
 
 
