@@ -157,8 +157,8 @@ namespace BraviVan.Components
                 if (string.IsNullOrEmpty(caption)) throw new MyException("Dialog caption is missing");
                 this.DialogTitle = caption;
                 // The progress bar covers both shown callbacks, because they may load data. If
-                // either one throws, HideProgressbar is skipped and the catch only reports the
-                // error.
+                // either one throws, HideProgressbar is skipped here and ShowError in the catch
+                // hides the bar as it reports the error.
                 Screen.ShowProgressbar("Nacitani");
                 await OnShown.InvokeAsync(paramarray);
                 await OnShownWithParam.InvokeAsync(new OpenArgs(dialogAction,this,paramarray));
