@@ -36,17 +36,11 @@ namespace BraviVan.Components
                 return;
             if (showProgressBar)
                 Screen.ShowProgressbar("ProbihaStahovani");
-            try
-            {
-                ParamsHelper parm = ParamsHelper.CreateOne(Value.Id);
-                // If nothing is returned, FirstOrDefault leaves Downloaded null.
-                Downloaded = (await Screen.LoadDataAsync<BlobFile>(parm)).FirstOrDefault();
-            }
-            finally
-            {
-                if (showProgressBar)
-                    Screen.HideProgressbar();
-            }
+            ParamsHelper parm = ParamsHelper.CreateOne(Value.Id);
+            // If nothing is returned, FirstOrDefault leaves Downloaded null.
+            Downloaded = (await Screen.LoadDataAsync<BlobFile>(parm)).FirstOrDefault();
+            if (showProgressBar)
+                Screen.HideProgressbar();
         }
         private void Preview()
         {

@@ -495,12 +495,19 @@ namespace BraviVan.Models
             if (ShowProgressBar)
                 ShowProgressbar("Nacitani");
             IEnumerable<T> result;
-            if (ThrowException)
-                result = await ApiDataSource.GetDataAsyncRaw<T>(param);
-            else
-                result = await ApiDataSource.GetDataAsync<T>(param);
-            if (ShowProgressBar)
-                HideProgressbar();
+            try
+            {
+                if (ThrowException)
+                    result = await ApiDataSource.GetDataAsyncRaw<T>(param);
+                else
+                    result = await ApiDataSource.GetDataAsync<T>(param);
+            }
+            finally
+            {
+                // Also when the load throws, so the bar does not outlive it.
+                if (ShowProgressBar)
+                    HideProgressbar();
+            }
             return result;
         }
         /// <summary>
