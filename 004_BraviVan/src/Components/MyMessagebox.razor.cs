@@ -67,6 +67,8 @@ namespace BraviVan.Components
         protected override void OnParametersSet()
         {
             base.OnParametersSet();
+            // Converted before the render that shows it; once the text holds "<br>" it is left
+            // alone so breaks are not doubled.
             if (!string.IsNullOrEmpty(Message) && !Message.Contains("<br>"))
             {
                 Message = Message.Replace(Environment.NewLine, "<br>");
@@ -92,16 +94,6 @@ namespace BraviVan.Components
             await Task.Delay(300);
             await Screen.Jsh.JSRuntime.InvokeAsync<object>("window.modalFocusHandler.addEvent", Id);
             await Screen.Jsh.FocusElement(ButtonId);
-        }
-
-        protected override void OnAfterRender(bool firstRender)
-        {
-            // Conversion runs only once; once the text holds "<br>" it is left alone so breaks are
-            // not doubled.
-            if (!string.IsNullOrEmpty(Message) && !Message.Contains("<br>"))
-            {
-                Message = Message.Replace(Environment.NewLine, "<br>");
-            }
         }
 
         public async Task OnOK(MouseEventArgs args)
