@@ -19,8 +19,8 @@ Public Class DocumentBindingBlazor
     Property DiffMU As Decimal?
     Property Barva As String
         Get
-            ' Reading Barva needs DocumentType to hold a value; .Value on an empty Integer?
-            ' throws InvalidOperationException.
+            ' Barva is Nothing when DocumentType holds no value.
+            If Not DocumentType.HasValue Then Return Nothing
             Return DruhDokladuESBlazor.GetColorType(DocumentType.Value)
         End Get
         Set(value As String)
