@@ -125,9 +125,9 @@ Public Class DokladyLstBlazor
     <ToExport(hide:=True)>
     Public Property DokladZaverky As Integer?
         Get
-            ' Returns Nothing only for Kod "ZAV" with Druh "4"; every other document yields its
-            ' CisloDokladu. Both tests are always evaluated, since And does not short-circuit.
-            If Not (Kod = "ZAV" And Druh = "4") Then Return CisloDokladu
+            ' Returns CisloDokladu only for Kod "ZAV" with Druh "4"; every other document yields
+            ' Nothing. Both tests are always evaluated, since And does not short-circuit.
+            If Kod = "ZAV" And Druh = "4" Then Return CisloDokladu
             Return Nothing
         End Get
         Set(value As Integer?)
@@ -149,8 +149,8 @@ Public Class DokladyLstBlazor
     <ToExport(hide:=True)>
     Public Property Barva As String
         Get
-            ' Needs DruhDokladuES to hold a value; reading Value of an empty Nullable throws
-            ' InvalidOperationException.
+            ' Gives Nothing when DruhDokladuES holds no value.
+            If Not DruhDokladuES.HasValue Then Return Nothing
             Return DruhDokladuESBlazor.GetColorType(DruhDokladuES.Value)
         End Get
         Set(ByVal Value As String)

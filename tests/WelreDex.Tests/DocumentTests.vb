@@ -103,10 +103,11 @@ Public Class DocumentTests
     <Fact>
     Public Sub ReportRowsDeriveTheirFlags()
         Dim r As New DokladyLstBlazor With {.CisloDokladu = 5, .Kod = "ZAV", .Druh = "4", .DruhDokladuES = 53}
-        Assert.Null(r.DokladZaverky)
-        r.Druh = "1"
         Assert.Equal(5, r.DokladZaverky)
+        r.Druh = "1"
+        Assert.Null(r.DokladZaverky)
         Assert.Equal("#009900", r.Barva)
+        Assert.Null(New DokladyLstBlazor().Barva)
         Assert.False(r.MaPodani)
         r.Podanis = {}
         Assert.False(r.MaPodani)
