@@ -43,8 +43,9 @@ Public Class PohybDetailBlazor
     <PridaTra.ToExport(Hide:=True)>
     Public Property DruhDokladuESBarva As String
         Get
-            ' Reading this requires DruhDokladuES to be set. If it is Nothing, .Value throws
-            ' InvalidOperationException. Assignments are ignored.
+            ' The colour comes from DruhDokladuES. If it is Nothing, no colour is
+            ' returned. Assignments are ignored.
+            If Not DruhDokladuES.HasValue Then Return Nothing
             Return DruhDokladuESBlazor.GetColorType(DruhDokladuES.Value)
 
         End Get
