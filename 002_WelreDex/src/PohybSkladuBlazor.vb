@@ -106,12 +106,14 @@ Public Class PohybSkladuBlazor
 	Public Property MnozstviPrubezne As Decimal?
 
 	''' <summary>
-	''' Calling .Value on an empty nullable throws, so reading this requires DruhDokladuES to be
-	''' set.
+	''' Returns Nothing when DruhDokladuES is empty, otherwise the color for its value.
 	''' </summary>
 	<ToExport(Hide:=True)>
 	Public Property DruhDokladuESBarva As String
 		Get
+			If Not DruhDokladuES.HasValue Then
+				Return Nothing
+			End If
 			Return DruhDokladuESBlazor.GetColorType(DruhDokladuES.Value)
 		End Get
 
