@@ -87,7 +87,7 @@ Public MustInherit Class EntityChange
     ''' </summary>
     Public Shared Function GetWarrnings(WarningString As String) As Dictionary(Of String, String())
         Dim l As New Dictionary(Of String, String())
-        If WarningString IsNot Nothing Then
+        If Not String.IsNullOrEmpty(WarningString) Then
             For Each fW As String In WarningString.Split("|"c)
                 Dim fS As String() = fW.Split("§"c)
                 l.Add(fS(0), fS(1).Split("*"c))

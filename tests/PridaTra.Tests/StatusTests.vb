@@ -54,5 +54,7 @@ Public Class StatusTests
         Assert.Equal({"Příliš dlouhý", "Prázdný"}, e.GetWarrnings()("Nazev"))
         Assert.True(e.HasWarrnings())
         Assert.Equal({"ICO"}, e.GetValidationFields())
+        e.WarningString = ""
+        Assert.False(e.HasWarrnings())
     End Sub
 End Class
