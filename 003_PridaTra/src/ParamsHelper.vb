@@ -268,9 +268,9 @@ Public Class ParamsHelper
         Dim ty As Type = pa.GetType
         Dim clon As ParamsHelper = Nothing
         Try
-            ' Activator needs a public parameterless constructor. If creation fails, the method
-            ' returns Nothing.
-            clon = CType(Activator.CreateInstance(ty), ParamsHelper)
+            ' Activator needs a parameterless constructor, public or not. If creation fails, the
+            ' method returns Nothing.
+            clon = CType(Activator.CreateInstance(ty, True), ParamsHelper)
         Catch ex As Exception
             Dim err = ex.Message
         End Try
@@ -674,7 +674,8 @@ Public Class ParamsHelper
     Private Function AddDatetimeOffset(ByVal name As String, ByVal value As DateTimeOffset?) As Boolean
         Dim sValue As String = Nothing
         If value.HasValue Then
-            Dim ticks As Long = value.Value.DateTime.Ticks
+            ' The ticks are taken at the whole-hour offset, so the instant is kept.
+            Dim ticks As Long = value.Value.ToOffset(New TimeSpan(value.Value.Offset.Hours, 0, 0)).DateTime.Ticks
             ' Only whole hours of the offset are kept, so +05:30 is stored as "5". The value is
             ' written as "ticks;5".
             Dim offset As String = value.Value.Offset.Hours.ToString
