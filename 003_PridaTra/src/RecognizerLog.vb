@@ -16,7 +16,7 @@ Public Class RecognizerLog
             If Me.DocumentNr Is Nothing And Me.InsertDate IsNot Nothing Then
                 docNrVal = Me.UserName & " " & String.Format("{0:d.M. yyyy}", Me.InsertDate)
             Else
-                docNrVal = CStr(Me.DocumentNr.Value)
+                docNrVal = If(Me.DocumentNr.HasValue, CStr(Me.DocumentNr.Value), Nothing)
             End If
             Return docNrVal
         End Get
