@@ -26,11 +26,11 @@ Public Class PodaniPolozkaBlazor
 
 
 	''' <summary>
-	''' StavPodani must be set; reading this with a null state throws InvalidOperationException.
-	''' Assigning has no effect.
+	''' Gives Nothing when StavPodani holds no value. Assigning has no effect.
 	''' </summary>
 	Public Property Barva() As String
 		Get
+			If Not StavPodani.HasValue Then Return Nothing
 			Return PodaniBlazor.GetBarva(StavPodani.Value)
 		End Get
 		Set(ByVal Value As String)
