@@ -271,8 +271,7 @@ Public Class ParamsHelper
             ' Activator needs a parameterless constructor, public or not. If creation fails, the
             ' method returns Nothing.
             clon = CType(Activator.CreateInstance(ty, True), ParamsHelper)
-        Catch ex As Exception
-            Dim err = ex.Message
+        Catch
         End Try
         If Not clon Is Nothing Then
             Call SyncEntity(Of ParamsHelper)(pa, clon)
@@ -679,7 +678,7 @@ Public Class ParamsHelper
             ' Only whole hours of the offset are kept, so +05:30 is stored as "5". The value is
             ' written as "ticks;5".
             Dim offset As String = value.Value.Offset.Hours.ToString
-            sValue = ticks.ToString & ";" & offset.ToString
+            sValue = ticks.ToString & ";" & offset
         End If
         Return AddString(name, sValue)
     End Function
