@@ -22,7 +22,7 @@ Public MustInherit Class EntityChange
                 l.Add(FieldName, New List(Of String)().ToArray())
             End If
 
-            Dim ll As List(Of String) = CType(l(FieldName), IEnumerable(Of String)).ToList()
+            Dim ll As List(Of String) = l(FieldName).ToList()
             ' Duplicates are kept, so the same text added twice appears twice.
             ll.Add(Message)
 
