@@ -15,6 +15,7 @@ Public Class ImportAndBlobTests
     <InlineData(100, 20, Nothing, 20, 120)>
     <InlineData(Nothing, 20, 20, 20, 120)>
     <InlineData(100, Nothing, 20, 20, 120)>
+    <InlineData(100, Nothing, 0, 0, 100)>
     Public Sub VatExclusiveRowDerivesTheMissingOne(exVat As Object, vat As Object, rate As Object, expRate As Integer, expTotal As Integer)
         Dim r As New DocumentProductImport.ItemRow With {.ExVat = ToDec(exVat), .Vat = ToDec(vat), .TaxRate = ToDec(rate)}
         r.CalcVatExcl()

@@ -118,10 +118,8 @@ Namespace DocumentProductImport
             End If
             'odvodit vat
             If Not ExVat Is Nothing AndAlso (Not TaxRate Is Nothing AndAlso Vat Is Nothing) Then
-                If TaxRate.Value <> 0 Then
-                    ' e.g. ExVat 100 at TaxRate 20 gives 20.
-                    Vat = Math.Round(ExVat.Value * (TaxRate.Value / 100), 2)
-                End If
+                ' e.g. ExVat 100 at TaxRate 20 gives 20, and at TaxRate 0 gives 0.
+                Vat = Math.Round(ExVat.Value * (TaxRate.Value / 100), 2)
             End If
             'odvodit Total
             Total = ExVat + Vat
