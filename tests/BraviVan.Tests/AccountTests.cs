@@ -255,6 +255,8 @@ public class AccountTests : BunitContext
         try
         {
             await screen.LoadDataAsync<CurrentUser>(ParamsHelper.CreateQueryParams(), false, false);
+            // After the dialog the call still fails: a delete the API refused is not reported done.
+            Assert.False(await screen.ApiDataSource.DeleteDataAsync("1", "adresablazor"));
         }
         finally
         {

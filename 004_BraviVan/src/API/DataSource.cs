@@ -502,8 +502,8 @@ namespace BraviVan.API
                         throw new MyException(errorText.ToString());
                     }
 
-                    // For 554 and 558 with a screen present, nothing is thrown. The dialog runs,
-                    // and the failed response is returned to the caller as if it had succeeded.
+                    // For 554 and 558 with a screen present, the dialog runs first, and the
+                    // failure is then thrown like the others.
                     if (status == 554)
                     {
                         if (screen == null)
@@ -577,6 +577,7 @@ namespace BraviVan.API
                         errorText.Append("</font>");
                         throw new MyException(errorText.ToString());
                     }
+                    throw new MyException(errorText.ToString());
                 }
             }
 
