@@ -38,6 +38,27 @@ public class FilesTests : BunitContext
     }
 
     [Fact]
+    public async Task AFileThatCannotBeFetchedShowsTheErrorAndKeepsTheDetail()
+    {
+        var screen = await DataApiServer.Screen(this);
+        string shown = null;
+        screen.OnShowMessageBox += (s, e) => { shown ??= e.Message; screen.MessageBoxResult = MessageBoxResults.ok; };
+        var detail = Render<MyFileGridDetail>(p => p.AddCascadingValue("Screen", screen).Add(d => d.Value, new BlobFile { Id = "1", FileName = "priloha.bin" }));
+        var uri = BraviVan.API.DataSource.API.UriData;
+        BraviVan.API.DataSource.API.UriData = "http://127.0.0.1:1/api/";
+        try
+        {
+            await detail.InvokeAsync(() => detail.Find("button[title=Stáhnout]").Click());
+            await DataApiServer.Until(() => Assert.NotNull(shown));
+        }
+        finally
+        {
+            BraviVan.API.DataSource.API.UriData = uri;
+        }
+        Assert.Contains("priloha.bin", detail.Markup);
+    }
+
+    [Fact]
     public async Task AFileGridOfTheFirstBlobTypeFollowsItsRecord()
     {
         var screen = await DataApiServer.Screen(this);

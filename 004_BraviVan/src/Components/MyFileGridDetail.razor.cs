@@ -37,8 +37,16 @@ namespace BraviVan.Components
             if (showProgressBar)
                 Screen.ShowProgressbar("ProbihaStahovani");
             ParamsHelper parm = ParamsHelper.CreateOne(Value.Id);
-            // If nothing is returned, FirstOrDefault leaves Downloaded null.
-            Downloaded = (await Screen.LoadDataAsync<BlobFile>(parm)).FirstOrDefault();
+            try
+            {
+                // If nothing is returned, FirstOrDefault leaves Downloaded null.
+                Downloaded = (await Screen.LoadDataAsync<BlobFile>(parm)).FirstOrDefault();
+            }
+            catch (Exception e)
+            {
+                // A failed load is shown and leaves Downloaded null, as an empty one does.
+                Screen.ShowError(e);
+            }
             if (showProgressBar)
                 Screen.HideProgressbar();
         }

@@ -484,8 +484,8 @@ namespace BraviVan.Models
         }
         public DataSource ApiDataSource { get; set; } = default!;
         /// <summary>
-        /// The progress bar is hidden only on success. ThrowException picks between the raw call
-        /// and the call that does not throw.
+        /// The progress bar is hidden also when the load throws. ThrowException picks between the
+        /// raw call and the call that does not throw.
         /// </summary>
         public async Task<IEnumerable<T>> LoadDataAsync<T>(ParamsHelper param, bool ShowProgressBar = true, bool ThrowException = true) where T : ApiDataBase
         {
