@@ -43,6 +43,28 @@ public class NoticesTests : BunitContext
     }
 
     [Fact]
+    public async Task ABellWhoseListFailsToLoadShowsTheErrorAndStopsLoading()
+    {
+        var screen = await DataApiServer.Screen(this);
+        screen.Token.CurrentUser.NotificationCount = 2;
+        string shown = null;
+        screen.OnShowMessageBox += (s, e) => { shown = e.Message; screen.MessageBoxResult = MyMessagebox.MessageBoxResults.ok; };
+        var bell = Render<MyUserNotifications>(p => p.AddCascadingValue("Screen", screen));
+        var uri = BraviVan.API.DataSource.API.UriData;
+        BraviVan.API.DataSource.API.UriData = "http://127.0.0.1:1/api/";
+        try
+        {
+            await bell.InvokeAsync(() => bell.Find("span.oi-bell").ParentElement.Click());
+            await DataApiServer.Until(() => Assert.NotNull(shown));
+        }
+        finally
+        {
+            BraviVan.API.DataSource.API.UriData = uri;
+        }
+        bell.WaitForAssertion(() => Assert.DoesNotContain(screen.Locate("Nacitani"), bell.Find(".dropdown-menu.show").TextContent), TimeSpan.FromSeconds(5));
+    }
+
+    [Fact]
     public async Task TheVersionHistoryListsTheReleasesMarksTheNewOneKnownAndOpensALink()
     {
         var screen = await DataApiServer.Screen(this);

@@ -53,16 +53,23 @@ namespace BraviVan.Components
 				query.QueryNamespace = "UserNotifications";
 
 				var data = new List<ApiNotification>();
-				foreach (var item in await Screen.LoadDataAsync<ApiData>(query))
+				try
 				{
-					// Each row's Summary holds a JSON-serialized notification; its shape must
-					// match ApiNotification.
-					data.Add(JsonConvert.DeserializeObject<ApiNotification>(item.Summary));
-				}
+					foreach (var item in await Screen.LoadDataAsync<ApiData>(query))
+					{
+						// Each row's Summary holds a JSON-serialized notification; its shape must
+						// match ApiNotification.
+						data.Add(JsonConvert.DeserializeObject<ApiNotification>(item.Summary));
+					}
 
-				// Data is replaced only after every row is parsed, so a failed load keeps the
-				// previous list.
-				Data = data;
+					// Data is replaced only after every row is parsed, so a failed load keeps the
+					// previous list.
+					Data = data;
+				}
+				catch (Exception ex)
+				{
+					Screen.ShowError(ex);
+				}
 				Loading = false;
 				StateHasChanged();
 			}	
@@ -75,7 +82,15 @@ namespace BraviVan.Components
 			{
 				var workerRequestQuery = new WorkerRequestQuery();
 				workerRequestQuery.AddValue("RequestId", n.RequestId);
-				var request = (await Screen.LoadDataAsync<ApiWorkerRequest>(workerRequestQuery)).FirstOrDefault();
+				ApiWorkerRequest request = null;
+				try
+				{
+					request = (await Screen.LoadDataAsync<ApiWorkerRequest>(workerRequestQuery)).FirstOrDefault();
+				}
+				catch (Exception ex)
+				{
+					Screen.ShowError(ex);
+				}
 
 				if (request != null)
 				{
